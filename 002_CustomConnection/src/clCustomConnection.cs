@@ -18,7 +18,7 @@ namespace Custom_Connection
 		// Defines which identity to take into account depending on the login name entered.
 		public static List<string> GetUserProfileName(string UserLogin, Dictionary<string, object> GlobalVariables, Dictionary<string, string> AvailableProfileNames, string FullPathToEstimate)
 		{
-			return new List<string>();
+			return GetIDFromCSV(UserLogin, GlobalVariables, AvailableProfileNames, FullPathToEstimate);
 		}
 
 

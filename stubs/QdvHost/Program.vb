@@ -1,0 +1,17 @@
+' Stand-in for the host estimating program: its Main is the host's part that loads
+' plug-ins and macros. Usage: QdvHost <verb> ...
+Module Program
+
+    Function Main(args As String()) As Integer
+        If args.Length = 0 Then
+            Console.WriteLine("usage: QdvHost login <plug-in dll> <estimate file> <login> <profile,profile,...> [VARIABLE=value ...]")
+            Return 2
+        End If
+        Select Case args(0).ToLower()
+            Case "login" : Return Login.Run(args)
+        End Select
+        Console.WriteLine("unknown verb: " & args(0))
+        Return 2
+    End Function
+
+End Module
