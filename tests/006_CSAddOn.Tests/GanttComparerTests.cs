@@ -1,0 +1,99 @@
+using System.Collections.Generic;
+using System.Globalization;
+using System.Linq;
+using System.Threading;
+using CSAddOn;
+using KS.Gantt;
+using Xunit;
+
+namespace CSAddOn.Tests
+{
+  public class GanttComparerTests
+  {
+    // Two levels of groups, added in this order: Walls > Masonry > (Mortar, Bricks); Foundations > (Excavation, Concrete); Roof.
+    readonly List<GanttItem> items = new List<GanttItem>();
+
+    public GanttComparerTests()
+    {
+      var walls = Add(new GroupItem(null, "W", "Walls"), "1");
+      var foundations = Add(new GroupItem(null, "F", "Foundations"), "2");
+      var masonry = Add(new GroupItem(walls, "W1", "Masonry"), "1.1");
+      Add(new GanttItem(foundations, "F1", "Excavation"), "2,2");
+      Add(new GanttItem(null, "R", "Roof"), "3");
+      Add(new GanttItem(masonry, "W11", "Mortar"), "1,12");
+      Add(new GanttItem(foundations, "F2", "Concrete"), "2.1");
+      Add(new GanttItem(masonry, "W12", "Bricks"), "1.11");
+    }
+
+    T Add<T>(T item, string position) where T : GanttItem
+    {
+      if (position != null) item.SetProperty("PositionOnScreen", position);
+      items.Insert(items.Count / 2, item);
+      return item;
+    }
+
+    // Sorts the whole list as the host does and gives the keys in their new order.
+    string Sorted(IComparer<GanttItem> comparer)
+    {
+      items.Sort(comparer);
+      return string.Join(" ", items.Select(i => i.Key));
+    }
+
+    [Fact]
+    public void TreeOrderPutsEachGroupBeforeItsItemsAndKeepsSiblingsInPlace()
+    {
+      Assert.Equal("W W1 W11 W12 F F1 F2 R", Sorted(new MyGanttItemComparer()));
+    }
+
+    [Fact]
+    public void AlphabeticGroupsSortGroupsByTextButKeepRowsInPlace()
+    {
+      Assert.Equal("F F1 F2 R W W1 W11 W12", Sorted(new MyGanttItemComparerByAlphabeticGroups()));
+    }
+
+    [Fact]
+    public void AlphabeticGroupsFallBackToKeyForEqualText()
+    {
+      var comparer = new MyGanttItemComparerByAlphabeticGroups();
+      var b = new GroupItem(null, "B", "Same");
+      var a = new GanttItem(null, "A", "Same");
+      Assert.True(comparer.Compare(a, b) < 0);
+      Assert.True(comparer.Compare(b, a) > 0);
+    }
+
+    [Fact]
+    public void WbsOrdersByPositionWrittenWithDotOrComma()
+    {
+      Assert.Equal("W W1 W12 W11 F F2 F1 R", Sorted(new MyGanttItemComparerAsWBS()));
+    }
+
+    [Fact]
+    public void WbsAnswersMinusOneBothWaysForAnItemWithoutPosition()
+    {
+      var comparer = new MyGanttItemComparerAsWBS();
+      var none = new GanttItem(null, "N", "No position");
+      Assert.Equal(-1, comparer.Compare(none, items[0]));
+      Assert.Equal(-1, comparer.Compare(items[0], none));
+    }
+
+    [Fact]
+    public void ConversionReadsDotAndCommaUnderACommaCulture()
+    {
+      var culture = Thread.CurrentThread.CurrentCulture;
+      var uiCulture = Thread.CurrentThread.CurrentUICulture;
+      try
+      {
+        Thread.CurrentThread.CurrentCulture = Thread.CurrentThread.CurrentUICulture = new CultureInfo("fr-FR");
+        var conversion = new ConversionFunctions();
+        Assert.Equal(1.5, conversion.USStringToDouble("1.5"));
+        Assert.Equal(1.5, conversion.USStringToDouble("1,5"));
+        Assert.Equal("1.5", conversion.AlwaysADot("1,5"));
+      }
+      finally
+      {
+        Thread.CurrentThread.CurrentCulture = culture;
+        Thread.CurrentThread.CurrentUICulture = uiCulture;
+      }
+    }
+  }
+}
