@@ -36,7 +36,8 @@ Module Gantt
                 depth += 1
                 p = p.ParentItem
             End While
-            Console.WriteLine(New String(" "c, depth * 2) & item.Key & "  " & item.Text & If(item.GetProperty("PositionOnScreen") Is Nothing, "", "  (" & item.GetProperty("PositionOnScreen").ToString() & ")"))
+            Dim position = item.GetProperty("PositionOnScreen")
+            Console.WriteLine(New String(" "c, depth * 2) & item.Key & "  " & item.Text & If(position Is Nothing, "", "  (" & position.ToString() & ")"))
         Next
         Return 0
     End Function
