@@ -506,7 +506,7 @@ namespace QDV_Web_Installer
                 return;
             }
 
-            if (Strings.InStr(OfficialOrBeta, "QDV_OR_PROMO+") != 0)
+            if (Strings.InStr(QDVorPromoPlus, "QDV_OR_PROMO+") != 0)
             {
                 // Shouldn't happen. Should  be customized by QDV 7
                 Interaction.MsgBox(QDV_Web_Installer.My.Resources.Resources.ApplicationNotCustomized, MsgBoxStyle.Critical, "");
