@@ -5,10 +5,12 @@ Module Program
     Function Main(args As String()) As Integer
         If args.Length = 0 Then
             Console.WriteLine("usage: QdvHost login <plug-in dll> <estimate file> <login> <profile,profile,...> [VARIABLE=value ...]")
+            Console.WriteLine("       QdvHost macro <macro dll> <estimate.xml> [selected HexIDs, comma separated]")
             Return 2
         End If
         Select Case args(0).ToLower()
             Case "login" : Return Login.Run(args)
+            Case "macro" : Return Macro.Run(args)
         End Select
         Console.WriteLine("unknown verb: " & args(0))
         Return 2
