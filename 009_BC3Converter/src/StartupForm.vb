@@ -112,74 +112,7 @@ Public Class StartupForm
                 ' chapters as 2.
                 Dim CurrentLevel As Integer = SplitPath.Length
                 Dim tmpQuantity As Double, tmpPrice As Double
-                ' A drop in depth closes every open group from the deepest down to CurrentLevel +
-                ' 1, one total row each. Example: going from level 4 to level 2 writes totals for
-                ' the headers at LevelRowMapping(3) and then LevelRowMapping(2).
-                If CurrentLevel < PreviousLevel Then
-                    For t As Integer = PreviousLevel To CurrentLevel + 1 Step -1
-                        .Cells(Row, 29).Value = .Cells(LevelRowMapping(t - 1), 29).Value
-                        .Cells(Row, 31).Value = .Cells(LevelRowMapping(t - 1), 31).Value
-                        .Cells(Row, 30).Value = .Cells(LevelRowMapping(t - 1), 30).Value
-                        .Cells(Row, 0).Value = .Cells(LevelRowMapping(t - 1), 0).Value
-                        ' Cells() is zero-based but A1 references are one-based, so Row + 1 is
-                        ' this row in the sheet. "1.ToString" binds before "+", and adding that
-                        ' string to an Integer makes a number again, so Row 10 gives "AG11". The
-                        ' result is AH = ROUND(AG*AF*AE, 2), where AG on a total row is the
-                        ' children's SUMIF.
-                        .Cells(Row, 33).Formula = "=ROUND(AG" & (Row + 1.ToString) & "*AF" & (Row + 1.ToString) & _
-                        "*AE" & (Row + 1.ToString) & ListSeparator & "2)"
-                        ' Sums AH over direct children only. The header sits at zero-based
-                        ' LevelRowMapping(t - 1), so its first child is sheet row +2, and sheet
-                        ' row Row is the line just above this total. Example: header at 10 and
-                        ' total at 15 give SUMIF(A12:A15, t-1, AH12:AH15).
-                        .Cells(Row, 32).Formula = "=ROUND(SUMIF(A" & (LevelRowMapping(t - 1) + 2.ToString) & ":A" & Row.ToString & ListSeparator & (t - 1.ToString) & _
-                        ListSeparator & "AH" & (LevelRowMapping(t - 1) + 2.ToString) & ":AH" & Row.ToString & ")" & ListSeparator & "2)"
-
-                        .Cells(Row, 26, Row, 33).Font.Color = Colors.Red
-                        .Cells(Row, 26, Row, 33).Font.Bold = True
-                        .Cells(Row, 28).Value = "Total: " & .Cells(LevelRowMapping(t - 1), 26).Value
-                        .Cells(Row, 28).HorizontalAlignment = HAlign.Right
-
-                        'Don't repeat results on item row after total row
-                        .Cells(LevelRowMapping(t - 1), 31).Value = Nothing
-                        .Cells(LevelRowMapping(t - 1), 32).Value = Nothing
-                        .Cells(LevelRowMapping(t - 1), 33).Value = Nothing
-                        .Cells(LevelRowMapping(t - 1), 0).Value = Nothing
-                        ' Only "Partida" groups get the framed block, with child rows marked 2 in
-                        ' column 34 and their efficiency copied to column 35. Other groups get a
-                        ' single grey total row in blue.
-                        If .Cells(LevelRowMapping(t - 1), 27).Text = "Partida" Then
-                            .Cells(LevelRowMapping(t - 1), 28).Font.Bold = True
-                            'Mark count and description column
-                            .Cells(LevelRowMapping(t - 1), 34).Value = 1
-                            .Cells(LevelRowMapping(t - 1), 35).Value = 1
-                            For r As Integer = LevelRowMapping(t - 1) + 1 To Row - 1
-                                .Cells(r, 34).Value = 2
-                                .Cells(r, 35).Value = .Cells(r, 30).Value
-                            Next r
-                            'Outline and format total row
-                            .Cells(LevelRowMapping(t - 1), 26, Row, 33).Borders(BordersIndex.EdgeRight).LineStyle = LineStyle.Continuous
-                            .Cells(LevelRowMapping(t - 1), 26, Row, 33).Borders(BordersIndex.EdgeLeft).LineStyle = LineStyle.Continuous
-                            .Cells(LevelRowMapping(t - 1), 26, Row, 33).Borders(BordersIndex.EdgeTop).LineStyle = LineStyle.Continuous
-                            .Cells(LevelRowMapping(t - 1), 26, Row, 33).Borders(BordersIndex.EdgeBottom).LineStyle = LineStyle.Continuous
-                            .Cells(LevelRowMapping(t - 1), 26, Row, 33).Borders(BordersIndex.InsideHorizontal).LineStyle = LineStyle.Continuous
-
-                            .Cells(LevelRowMapping(t - 1), 26, LevelRowMapping(t - 1), 33).Interior.Color = Colors.Ivory
-                            .Cells(LevelRowMapping(t - 1) + 1, 26, Row - 1, 33).Interior.Color = Colors.White
-                            .Cells(Row, 26, Row, 33).Interior.Color = Colors.Ivory
-                        Else
-                            .Cells(Row, 26, Row, 33).Interior.Color = Colors.LightGray
-                            .Cells(Row, 26, Row, 33).Font.Bold = True
-                            .Cells(Row, 26, Row, 33).Font.Color = Colors.Blue
-                            .Cells(Row, 26, Row, 33).Borders(BordersIndex.EdgeRight).LineStyle = LineStyle.Continuous
-                            .Cells(Row, 26, Row, 33).Borders(BordersIndex.EdgeLeft).LineStyle = LineStyle.Continuous
-                            .Cells(Row, 26, Row, 33).Borders(BordersIndex.EdgeTop).LineStyle = LineStyle.Continuous
-                            .Cells(Row, 26, Row, 33).Borders(BordersIndex.EdgeBottom).LineStyle = LineStyle.Continuous
-                            .Cells(Row, 28, Row, 33).Borders(BordersIndex.InsideHorizontal).LineStyle = LineStyle.Continuous
-                        End If
-                        Row += 1
-                    Next t
-                End If
+                CloseGroups(PreviousLevel, CurrentLevel, Row, LevelRowMapping)
 
                 LevelRowMapping(CurrentLevel) = Row
                 .Cells(Row, 0).Value = CurrentLevel - 1
@@ -238,8 +171,83 @@ Public Class StartupForm
                 Row += 1
             End With
         Next TheNode
+        ' After the last node the groups still open close as if another first-level chapter
+        ' (level 2) followed, so the last chapter gets its total too.
+        CloseGroups(PreviousLevel, 2, Row, LevelRowMapping)
         Me.WorkbookView1.ActiveWorkbookSet.CalculateFull()
         Me.WorkbookView1.ActiveWorkbookSet.Calculation = Calculation.Automatic
+    End Sub
+    Private Sub CloseGroups(PreviousLevel As Integer, CurrentLevel As Integer, ByRef Row As Integer, LevelRowMapping() As Integer)
+        With Me.WorkbookView1.ActiveWorkbook.Worksheets("Descomposición")
+            ' A drop in depth closes every open group from the deepest down to CurrentLevel +
+            ' 1, one total row each. Example: going from level 4 to level 2 writes totals for
+            ' the headers at LevelRowMapping(3) and then LevelRowMapping(2).
+            If CurrentLevel < PreviousLevel Then
+                For t As Integer = PreviousLevel To CurrentLevel + 1 Step -1
+                    .Cells(Row, 29).Value = .Cells(LevelRowMapping(t - 1), 29).Value
+                    .Cells(Row, 31).Value = .Cells(LevelRowMapping(t - 1), 31).Value
+                    .Cells(Row, 30).Value = .Cells(LevelRowMapping(t - 1), 30).Value
+                    .Cells(Row, 0).Value = .Cells(LevelRowMapping(t - 1), 0).Value
+                    ' Cells() is zero-based but A1 references are one-based, so Row + 1 is
+                    ' this row in the sheet. "1.ToString" binds before "+", and adding that
+                    ' string to an Integer makes a number again, so Row 10 gives "AG11". The
+                    ' result is AH = ROUND(AG*AF*AE, 2), where AG on a total row is the
+                    ' children's SUMIF.
+                    .Cells(Row, 33).Formula = "=ROUND(AG" & (Row + 1.ToString) & "*AF" & (Row + 1.ToString) & _
+                    "*AE" & (Row + 1.ToString) & ListSeparator & "2)"
+                    ' Sums AH over direct children only. The header sits at zero-based
+                    ' LevelRowMapping(t - 1), so its first child is sheet row +2, and sheet
+                    ' row Row is the line just above this total. Example: header at 10 and
+                    ' total at 15 give SUMIF(A12:A15, t-1, AH12:AH15).
+                    .Cells(Row, 32).Formula = "=ROUND(SUMIF(A" & (LevelRowMapping(t - 1) + 2.ToString) & ":A" & Row.ToString & ListSeparator & (t - 1.ToString) & _
+                    ListSeparator & "AH" & (LevelRowMapping(t - 1) + 2.ToString) & ":AH" & Row.ToString & ")" & ListSeparator & "2)"
+
+                    .Cells(Row, 26, Row, 33).Font.Color = Colors.Red
+                    .Cells(Row, 26, Row, 33).Font.Bold = True
+                    .Cells(Row, 28).Value = "Total: " & .Cells(LevelRowMapping(t - 1), 26).Value
+                    .Cells(Row, 28).HorizontalAlignment = HAlign.Right
+
+                    'Don't repeat results on item row after total row
+                    .Cells(LevelRowMapping(t - 1), 31).Value = Nothing
+                    .Cells(LevelRowMapping(t - 1), 32).Value = Nothing
+                    .Cells(LevelRowMapping(t - 1), 33).Value = Nothing
+                    .Cells(LevelRowMapping(t - 1), 0).Value = Nothing
+                    ' Only "Partida" groups get the framed block, with child rows marked 2 in
+                    ' column 34 and their efficiency copied to column 35. Other groups get a
+                    ' single grey total row in blue.
+                    If .Cells(LevelRowMapping(t - 1), 27).Text = "Partida" Then
+                        .Cells(LevelRowMapping(t - 1), 28).Font.Bold = True
+                        'Mark count and description column
+                        .Cells(LevelRowMapping(t - 1), 34).Value = 1
+                        .Cells(LevelRowMapping(t - 1), 35).Value = 1
+                        For r As Integer = LevelRowMapping(t - 1) + 1 To Row - 1
+                            .Cells(r, 34).Value = 2
+                            .Cells(r, 35).Value = .Cells(r, 30).Value
+                        Next r
+                        'Outline and format total row
+                        .Cells(LevelRowMapping(t - 1), 26, Row, 33).Borders(BordersIndex.EdgeRight).LineStyle = LineStyle.Continuous
+                        .Cells(LevelRowMapping(t - 1), 26, Row, 33).Borders(BordersIndex.EdgeLeft).LineStyle = LineStyle.Continuous
+                        .Cells(LevelRowMapping(t - 1), 26, Row, 33).Borders(BordersIndex.EdgeTop).LineStyle = LineStyle.Continuous
+                        .Cells(LevelRowMapping(t - 1), 26, Row, 33).Borders(BordersIndex.EdgeBottom).LineStyle = LineStyle.Continuous
+                        .Cells(LevelRowMapping(t - 1), 26, Row, 33).Borders(BordersIndex.InsideHorizontal).LineStyle = LineStyle.Continuous
+
+                        .Cells(LevelRowMapping(t - 1), 26, LevelRowMapping(t - 1), 33).Interior.Color = Colors.Ivory
+                        .Cells(LevelRowMapping(t - 1) + 1, 26, Row - 1, 33).Interior.Color = Colors.White
+                        .Cells(Row, 26, Row, 33).Interior.Color = Colors.Ivory
+                    Else
+                        .Cells(Row, 26, Row, 33).Interior.Color = Colors.LightGray
+                        .Cells(Row, 26, Row, 33).Font.Bold = True
+                        .Cells(Row, 26, Row, 33).Font.Color = Colors.Blue
+                        .Cells(Row, 26, Row, 33).Borders(BordersIndex.EdgeRight).LineStyle = LineStyle.Continuous
+                        .Cells(Row, 26, Row, 33).Borders(BordersIndex.EdgeLeft).LineStyle = LineStyle.Continuous
+                        .Cells(Row, 26, Row, 33).Borders(BordersIndex.EdgeTop).LineStyle = LineStyle.Continuous
+                        .Cells(Row, 26, Row, 33).Borders(BordersIndex.EdgeBottom).LineStyle = LineStyle.Continuous
+                        .Cells(Row, 28, Row, 33).Borders(BordersIndex.InsideHorizontal).LineStyle = LineStyle.Continuous
+                    End If
+                    Row += 1
+                Next t
+            End If
+        End With
     End Sub
     Public Function GetChildren(parentNode As TreeNode) As List(Of TreeNode)
         Dim childNodes As List(Of TreeNode) = New List(Of TreeNode)()
