@@ -280,7 +280,7 @@ Public Class DBDataReaderService
 
     Public Overrides ReadOnly Property Item(ordinal As Integer) As Object
         Get
-            Return Nothing
+            Return ReadProp(ordinal)
         End Get
     End Property
 
