@@ -9,6 +9,9 @@ runner="$packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
 export MONO_IOMAP=all
 rc=0
 for dll in tests/*/bin/Debug/*.Tests.dll; do
-  timeout 1200 xvfb-run -a mono "$runner" "$dll" -parallel none -noshadow || rc=1
+  # Each assembly gets a home of its own: Mono keeps the file dialogs' last folder and the user's registry there.
+  home=$(mktemp -d)
+  HOME=$home timeout 1200 xvfb-run -a mono "$runner" "$dll" -parallel none -noshadow || rc=1
+  rm -rf "$home"
 done
 exit $rc
