@@ -1,0 +1,8 @@
+-- Stand-in for the host's set catalogue as a local file (SQLite). A file holds one tree, so
+-- TreeTable has no TreeID; FieldNames has no ColumnXLFormula.
+CREATE TABLE Groups (RowID INTEGER PRIMARY KEY AUTOINCREMENT, Reference VARCHAR(50), Description TEXT, Manufacturer VARCHAR(100), UserDefinedField VARCHAR(100), Family VARCHAR(100), TreePath VARCHAR(255), ArticleDate DATETIME, KeepDepths INTEGER, SetImage BLOB);
+CREATE TABLE xTendedFieldData (RowID INTEGER PRIMARY KEY AUTOINCREMENT, IDInGroups INTEGER, FieldName VARCHAR(50), FieldValue VARCHAR(255));
+CREATE TABLE FieldNames (RowID INTEGER PRIMARY KEY AUTOINCREMENT, FieldName VARCHAR(50), Caption VARCHAR(100));
+CREATE TABLE SettingsTable (RowID INTEGER PRIMARY KEY AUTOINCREMENT, SettingName VARCHAR(50), SettingValue VARCHAR(255));
+CREATE TABLE TreeTable (RowID INTEGER PRIMARY KEY AUTOINCREMENT, NodePath VARCHAR(255) UNIQUE, Caption VARCHAR(100));
+CREATE TABLE GlobalVars (RowID INTEGER PRIMARY KEY AUTOINCREMENT, VarName VARCHAR(50) UNIQUE, VarValue VARCHAR(255));
