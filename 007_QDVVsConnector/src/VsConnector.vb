@@ -415,10 +415,10 @@ Public Class VsConnector
     Private Sub SafelyCallMeFromAnyThread(a As Action)
         ' BeginInvoke always queues, even from the UI thread. Send is the highest priority, so
         ' the call runs ahead of other queued work.
-        uiDispatcher.BeginInvoke(a, DispatcherPriority.Send, New Object() {})
+        uiDispatcher.BeginInvoke(DispatcherPriority.Send, a)
     End Sub
 
     Private Sub SafelyCallMeFromAnyThread(a As Action(Of String), param As String)
-        uiDispatcher.BeginInvoke(a, DispatcherPriority.Send, New Object() {param})
+        uiDispatcher.BeginInvoke(DispatcherPriority.Send, a, param)
     End Sub
 End Class

@@ -40,7 +40,7 @@ Module Macro
     End Function
 
     ''' <summary>The host's object for a parameter of the entry method, picked by its type.</summary>
-    Private Function ArgumentFor(type As Type, estimate As QdvHost.Estimate, selection As String, context As QDVUserAPI.CallingContext) As Object
+    Friend Function ArgumentFor(type As Type, estimate As QdvHost.Estimate, selection As String, context As QDVUserAPI.CallingContext) As Object
         If type Is GetType(QDVUserAPI.QDVEstimate) Then Return New QDVUserAPI.QDVEstimate(estimate, selection)
         If type Is GetType(QDVUserAPI.CallingContext) Then Return context
         Throw New ArgumentException("The host has no argument of type " & type.FullName & " for the macro.")

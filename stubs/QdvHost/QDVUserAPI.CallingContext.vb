@@ -2,8 +2,12 @@
 Namespace QDVUserAPI
 
     Public Class CallingContext
+        Implements Qdv.UserApi.ICommonCallingContext
+
         ''' <summary>Set by the macro to tell the host to drop what it did.</summary>
-        Public Property MustCancel As Boolean
+        Public Property MustCancel As Boolean Implements Qdv.UserApi.ICommonCallingContext.MustCancel
+
+        Public Property UserDefinedObject As Object Implements Qdv.UserApi.ICommonCallingContext.UserDefinedObject
     End Class
 
 End Namespace

@@ -1,6 +1,6 @@
 ' Stand-in for the host's estimate data, which the host's APIs read and write: global variables,
 ' the WBS items (nested in WBS order, each with a HexID and named fields) and each item's minute
-' rows (named fields), kept in a small XML file.
+' rows (named fields), and its macros, kept in a small XML file.
 Imports System.ComponentModel
 Imports System.Globalization
 Imports System.Xml.Serialization
@@ -12,6 +12,8 @@ Namespace QdvHost
         Public Property GlobalVariables As New FieldSet
         <XmlElement("Item")>
         Public Property Items As New List(Of EstimateItem)
+        <XmlElement("Macro")>
+        Public Property Macros As New List(Of EstimateMacro)
 
         Public Shared Function Load(path As String) As Estimate
             Using reader As New StreamReader(path)
