@@ -46,8 +46,8 @@ Public Class IdeTests
     End Function
 
     ' Runs "QdvHost vs" on the macro ListRows, which opens it, then the commands; a message box with
-    ' the title answer is answered with its default button. Returns what the host printed.
-    Private Function Host(commands As String, Optional home As String = "home", Optional registry As String = "registry", Optional answer As String = Nothing) As String
+    ' the title answer is answered with keys. Returns what the host printed.
+    Private Function Host(commands As String, Optional home As String = "home", Optional registry As String = "registry", Optional answer As String = Nothing, Optional keys As String = "Return") As String
         Dim bin = AppDomain.CurrentDomain.BaseDirectory
         Dim info As New ProcessStartInfo("mono", String.Format("""{0}"" vs ""{1}"" ""{2}"" ListRows", Path.Combine(bin, "QdvHost.exe"), Path.Combine(bin, "QDVVsConnector.dll"), Path.Combine(Folder, "estimate.xml"))) With {
             .UseShellExecute = False, .RedirectStandardInput = True, .RedirectStandardOutput = True}
@@ -69,7 +69,7 @@ Public Class IdeTests
                 Assert.True(id <> "", "no window " & answer)
                 Threading.Thread.Sleep(500)
                 Xdotool("windowfocus --sync " & id.Split(CChar(vbLf))(0))
-                Xdotool("key Return")
+                Xdotool("key " & keys)
             End If
             If Not p.WaitForExit(60000) Then p.Kill()
             Return output.Result
@@ -97,6 +97,22 @@ Public Class IdeTests
         Dim output = Host("", home:="other", answer:="QDV extension required")
         Assert.Contains(String.Format(ConnectorTests.Text("ExtensionDisabled"), "Visual Studio 2015"), output)
         Assert.Contains("No IDE is open.", output)
+    End Sub
+
+    ' A newer extension beside the host is offered; declining it goes on opening the macro.
+    <Fact>
+    Public Sub ANewerExtensionIsOfferedAndDecliningOpensTheMacro()
+        Dim vsix = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "QdvMacros.VsPackage.2010-2015.vsix")
+        Using zip = IO.Compression.ZipFile.Open(vsix, IO.Compression.ZipArchiveMode.Create), writer As New StreamWriter(zip.CreateEntry("extension.vsixmanifest").Open())
+            writer.Write(File.ReadAllText(Directory.GetFiles(Path.Combine(Folder, "vs14"), "*.vsixmanifest", SearchOption.AllDirectories)(0)).Replace("<Version>1.0<", "<Version>1.2<"))
+        End Using
+        Try
+            Dim output = Host("", answer:="QDV extension required", keys:="Tab Return")
+            Assert.Contains(String.Format(ConnectorTests.Text("NewerVsixExists"), "Visual Studio 2015"), output)
+            Assert.Contains("IDE 14.0 open (1 running): window visible True, activated 1 time(s), solution " & Folder, output)
+        Finally
+            File.Delete(vsix)
+        End Try
     End Sub
 
     <Fact>
