@@ -18,7 +18,6 @@ Public Class DbConnectionService
 
     Private connectionStringValue As String
     Private db As New Database
-    Private serverVersionValue As String
     Private stateValue As ConnectionState = ConnectionState.Closed
 
     Public Overrides Property ConnectionString As String
@@ -46,9 +45,12 @@ Public Class DbConnectionService
         End Get
     End Property
 
+    ''' <summary>
+    ''' ServerVersion and ChangeDatabase are required by DbConnection, but no caller uses them.
+    ''' </summary>
     Public Overrides ReadOnly Property ServerVersion As String
         Get
-            Return serverVersionValue
+            Throw New NotImplementedException()
         End Get
     End Property
 
@@ -67,13 +69,11 @@ Public Class DbConnectionService
     Public Overrides Sub Open()
         Dim answer = Post("open", New With {.server = db.Server, .database = db.DatabaseName, .username = db.Username, .password = db.Password})
         session = answer.Value(Of String)("session")
-        serverVersionValue = answer.Value(Of String)("serverVersion")
         stateValue = ConnectionState.Open
     End Sub
 
     Public Overrides Sub ChangeDatabase(databaseName As String)
-        If stateValue = ConnectionState.Open Then Post("changeDatabase", New With {session, .database = databaseName})
-        db.DatabaseName = databaseName
+        Throw New NotImplementedException()
     End Sub
 
     Public Overrides Sub Close()

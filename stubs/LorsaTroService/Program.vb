@@ -1,6 +1,6 @@
 ' Stand-in for the web service that the LorsaTro.Server provider (001_LorsaTroServer) reaches: it
 ' listens on http://127.0.0.1:{port}/ (port from the command line), takes the provider's JSON
-' POSTs (open, execute, begin, commit, rollback, changeDatabase, close) and runs them on MariaDB
+' POSTs (open, execute, begin, commit, rollback, close) and runs them on MariaDB
 ' through MySqlConnector, one database connection and transaction per open client connection;
 ' parameters are input values (name, DbType, value).
 ' Errors answer status 500 with {"error": message}.
@@ -57,7 +57,7 @@ Module Program
             SyncLock sessions
                 sessions(id) = New Session With {.Connection = connection}
             End SyncLock
-            Return New With {.session = id, .serverVersion = connection.ServerVersion}
+            Return New With {.session = id}
         End If
 
         Dim session As Session
@@ -75,8 +75,6 @@ Module Program
             Case "rollback"
                 session.Transaction.Rollback()
                 session.Transaction = Nothing
-            Case "changeDatabase"
-                session.Connection.ChangeDatabase(request.Value(Of String)("database"))
             Case "close"
                 SyncLock sessions
                     sessions.Remove(request.Value(Of String)("session"))
