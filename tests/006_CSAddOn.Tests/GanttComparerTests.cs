@@ -27,7 +27,7 @@ namespace CSAddOn.Tests
 
     T Add<T>(T item, string position) where T : GanttItem
     {
-      if (position != null) item.SetProperty("PositionOnScreen", position);
+      item.SetProperty("PositionOnScreen", position);
       items.Insert(items.Count / 2, item);
       return item;
     }
