@@ -22,16 +22,9 @@ Public Class Ide
     End Sub
 
     Public Sub Quit() Implements DTE.Quit
-        _Solution.Close()
         _MainWindow.Visible = False
         Instances.Remove(Me)
     End Sub
-
-    Public ReadOnly Property Name As String Implements DTE.Name
-        Get
-            Return "Microsoft Visual Studio"
-        End Get
-    End Property
 
     Public ReadOnly Property Version As String Implements DTE.Version
         Get
@@ -66,6 +59,11 @@ Public Class Ide
     ''' <summary>True: the IDE stays open when its last client lets it go.</summary>
     Public Property UserControl As Boolean Implements DTE.UserControl
 
+    Public ReadOnly Property Name As String Implements DTE.Name
+        Get
+            Throw New NotImplementedException()
+        End Get
+    End Property
     Public Function GetObject(Name As String) As Object Implements DTE.GetObject
         Throw New NotImplementedException()
     End Function

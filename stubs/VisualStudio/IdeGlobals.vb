@@ -18,16 +18,14 @@ Public Class IdeGlobals
 
     Public ReadOnly Property VariableExists(Name As String) As Boolean Implements Globals.VariableExists
         Get
-            Return Values.ContainsKey(Name)
+            Throw New NotImplementedException()
         End Get
     End Property
-
     Public ReadOnly Property VariableNames As Object Implements Globals.VariableNames
         Get
-            Return Values.Keys.ToArray()
+            Throw New NotImplementedException()
         End Get
     End Property
-
     Public ReadOnly Property DTE As DTE Implements Globals.DTE
         Get
             Throw New NotImplementedException()

@@ -13,10 +13,6 @@ Public Class IdeSolution
         _FullName = IO.Path.GetFullPath(FileName)
     End Sub
 
-    Public Sub Close(Optional SaveFirst As Boolean = False) Implements _Solution.Close
-        _FullName = ""
-    End Sub
-
     ''' <summary>The open solution's file, "" when none is open.</summary>
     Public ReadOnly Property FullName As String Implements _Solution.FullName
         Get
@@ -24,12 +20,14 @@ Public Class IdeSolution
         End Get
     End Property
 
+    Public Sub Close(Optional SaveFirst As Boolean = False) Implements _Solution.Close
+        Throw New NotImplementedException()
+    End Sub
     Public ReadOnly Property IsOpen As Boolean Implements _Solution.IsOpen
         Get
-            Return _FullName <> ""
+            Throw New NotImplementedException()
         End Get
     End Property
-
     Public Function Item(index As Object) As Project Implements _Solution.Item
         Throw New NotImplementedException()
     End Function
