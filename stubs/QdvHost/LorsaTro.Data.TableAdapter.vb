@@ -1,7 +1,7 @@
 ' Stand-in for the host's table adapter (LorsaTro.Data.TableAdapter): inserts rows into one table
-' through a command with a parameter "@" & column for each column added.
+' through a command with a parameter "@" & column for each column added. The migration (005) inserts
+' only into server databases.
 Imports System.Data.Common
-Imports Mono.Data.Sqlite
 Imports MySqlConnector
 
 Namespace LorsaTro.Data
@@ -48,10 +48,8 @@ Namespace LorsaTro.Data
                 InsertCommand.ExecuteNonQuery()
             Catch ex As MySqlException When IgnoreDuplicatedPrimaryKeyOnInsert AndAlso ex.ErrorCode = MySqlErrorCode.DuplicateKeyEntry
                 Return Long.MinValue
-            Catch ex As SqliteException When IgnoreDuplicatedPrimaryKeyOnInsert AndAlso ex.ErrorCode = SQLiteErrorCode.Constraint
-                Return Long.MinValue
             End Try
-            Return CLng(_conMgr.GetScalarValue(If(_conMgr.IsFileDatabase, "select last_insert_rowid()", "select last_insert_id()"), Transaction))
+            Return CLng(_conMgr.GetScalarValue("select last_insert_id()", Transaction))
         End Function
 
     End Class
