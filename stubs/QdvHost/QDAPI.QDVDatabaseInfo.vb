@@ -10,19 +10,12 @@ Namespace QDAPI
             ConnectionManager = Common.GetConnectionManager(path, "")
         End Sub
 
-        ' A file's type is its extension; a server database's is its main table (Articles or Groups).
-        ' Anything else is of neither type.
+        ' The type is read for server databases only (005): their main table (Articles or Groups) tells
+        ' it. Anything else is of neither type.
         Public ReadOnly Property QDVDatabaseType As Common.DatabaseType
             Get
-                If ConnectionManager.IsFileDatabase Then
-                    Dim ext = Path.GetExtension(QdvDbPath.FullPath).ToLowerInvariant()
-                    If ext = Common.ArticleDatabaseExtension Then Return Common.DatabaseType.ArticleDatabase
-                    If ext = Common.SetDatabaseExtension Then Return Common.DatabaseType.SetDatabase
-                ElseIf ConnectionManager.TableExists("Articles") Then
-                    Return Common.DatabaseType.ArticleDatabase
-                ElseIf ConnectionManager.TableExists("Groups") Then
-                    Return Common.DatabaseType.SetDatabase
-                End If
+                If ConnectionManager.TableExists("Articles") Then Return Common.DatabaseType.ArticleDatabase
+                If ConnectionManager.TableExists("Groups") Then Return Common.DatabaseType.SetDatabase
                 Return CType(0, Common.DatabaseType)
             End Get
         End Property
