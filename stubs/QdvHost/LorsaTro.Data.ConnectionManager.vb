@@ -93,18 +93,10 @@ Namespace LorsaTro.Data
             Return value.ToOADate()
         End Function
 
-        ' A date as the database returns it (a date, a number or a text); Date.MinValue for none.
+        ' A date as a catalogue file's DATETIME column returns it (Mono.Data.Sqlite reads it as a Date);
+        ' Date.MinValue for none.
         Public Function ToDateTime(value As Object, dateOnly As Boolean) As Date
-            Dim result As Date
-            If value Is Nothing OrElse value Is DBNull.Value Then
-                result = Date.MinValue
-            ElseIf TypeOf value Is Date Then
-                result = CDate(value)
-            ElseIf TypeOf value Is String Then
-                result = Date.Parse(CStr(value), Globalization.CultureInfo.InvariantCulture)
-            Else
-                result = Date.FromOADate(Convert.ToDouble(value))
-            End If
+            Dim result = If(value Is DBNull.Value, Date.MinValue, CDate(value))
             Return If(dateOnly, result.Date, result)
         End Function
 
