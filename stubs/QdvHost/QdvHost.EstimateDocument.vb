@@ -47,7 +47,8 @@ Namespace QdvHost
         End Function
 
         ''' <summary>Runs the macro on the estimate, as the macro verb does; unless the macro cancels or
-        ''' fails, saveEstimate writes what it changed to the file. A failure is the problem reported.</summary>
+        ''' fails, saveEstimate writes what it changed to the file. A failure is the problem reported; the
+        ''' caller (007) shows it itself, so showProblems is not read.</summary>
         Public Sub RunCompiledNormalMacro(assemblyPath As String, ByRef problems As String(), context As Qdv.UserApi.ICommonCallingContext, saveEstimate As Boolean, showProblems As Boolean) Implements QDVUserAPI.IMacroOwner.RunCompiledNormalMacro
             problems = Nothing
             Dim estimate = QdvHost.Estimate.Load(FullName)
@@ -57,7 +58,6 @@ Namespace QdvHost
             Catch ex As Exception
                 problems = {If(TypeOf ex Is TargetInvocationException, ex.InnerException, ex).Message}
             End Try
-            If showProblems AndAlso problems IsNot Nothing Then QDAPI.Common.MsgBox(problems(0), MsgBoxStyle.Critical, Name, MsgBoxResult.Ok)
             If saveEstimate AndAlso problems Is Nothing AndAlso Not context.MustCancel Then estimate.Save(FullName)
         End Sub
     End Class
