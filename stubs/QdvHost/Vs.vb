@@ -1,4 +1,4 @@
-' The host's "edit in Visual Studio" for a macro of an estimate: loads the connector DLL, gets the
+' Stand-in for the host's "edit in Visual Studio" for a macro of an estimate: loads the connector DLL, gets the
 ' connector for the macro and opens it in the IDE. Then it reads commands from the console and calls
 ' the connector as the IDE's extension does, taking it from the IDE's globals, while it pumps the
 ' dispatcher as the host's message loop does, and prints what happened.
