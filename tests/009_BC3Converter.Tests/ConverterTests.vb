@@ -50,10 +50,12 @@ Public Class ConverterTests
         Return bc3
     End Function
 
-    ' Clicks a menu item as a user does; a timer answers the file dialog with fileName, and reads
-    ' and closes the message boxes (Mono's keeps its text in a private field).
+    ' Clicks a menu item as a user does; a timer answers the file dialog with fileName (after the
+    ' tick, so that a message box on the way is closed by the next; at the third try it cancels, so
+    ' that a dialog refusing the name fails the test instead of hanging it), and reads and closes
+    ' the message boxes (Mono's keeps its text in a private field).
     Private Sub Click(menu As String, item As String, fileName As String)
-        Dim timer As New System.Windows.Forms.Timer With {.Interval = 200}
+        Dim timer As New System.Windows.Forms.Timer With {.Interval = 200}, tries As Integer = 0
         AddHandler timer.Tick,
             Sub()
                 For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
@@ -63,9 +65,10 @@ Public Class ConverterTests
                         Shown.Add(f.Text & ": " & CStr(text.GetValue(f)))
                         f.Close()
                     Else
+                        tries += 1
                         Dim controls As List(Of Control) = AllControls(f)
                         controls.OfType(Of ComboBox)().First(Function(c) c.GetType() Is GetType(ComboBox) AndAlso c.DropDownStyle = ComboBoxStyle.DropDown).Text = fileName
-                        controls.OfType(Of Button)().First(Function(b) b.Text = "Open" OrElse b.Text = "Save").PerformClick()
+                        f.BeginInvoke(New Action(AddressOf controls.OfType(Of Button)().First(Function(b) If(tries < 3, b.Text = "Open" OrElse b.Text = "Save", b.Text = "Cancel")).PerformClick))
                     End If
                 Next
             End Sub
