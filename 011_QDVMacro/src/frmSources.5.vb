@@ -156,7 +156,7 @@ Partial Public Class frmSources
     Else
       StartI = 0
     End If
-    Max = 250
+    Max = StartI + 250
     Max = If((ListView1.Items.Count - 1) < Max, (ListView1.Items.Count - 1), Max)
     For i = StartI To Max
       If Not MyTaskList.ContainsKey(i) Then
@@ -449,8 +449,7 @@ Partial Public Class frmSources
       FileDialog.Filter = " (*.xlsx)|*.xlsx"
       FileDialog.InitialDirectory = PathUsed
       FileDialog.FileName = filename
-      FileDialog.ShowDialog()
-      File = FileDialog.FileName
+      If FileDialog.ShowDialog() = System.Windows.Forms.DialogResult.OK Then File = FileDialog.FileName
       FileDialog.Dispose()
 
       If File <> "" Then

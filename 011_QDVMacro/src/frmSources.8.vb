@@ -316,8 +316,8 @@ Partial Public Class frmSources
             ' WorkbookView.
             WorkbookView2.GetLock()
 
-            ' The layout expects at least 16 shapes. Shapes 0 to 8 switch their list source
-            ' between columns B and H, shapes 9 to 15 between C and I. A file with fewer shapes
+            ' The layout expects at least 17 shapes. Shapes 0 to 8 switch their list source
+            ' between columns B and H, shapes 9 to 16 between C and I. A file with fewer shapes
             ' throws on the index and ends in the old-version message.
             If MyActiveSheet.Shapes.Count > 0 Then
                 For i As Integer = 0 To 8
@@ -332,7 +332,7 @@ Partial Public Class frmSources
                     End If
 
                 Next
-                For j As Integer = 9 To 15
+                For j As Integer = 9 To 16
                     If CheckBox2.Checked Then
                         MyActiveSheet.Shapes(j).ControlFormat.ListFillRange = _
                                 MyActiveSheet.Shapes(j).ControlFormat.ListFillRange.Replace("C", "I")

@@ -13,8 +13,9 @@ Module Macro
         Dim estimate = QdvHost.Estimate.Load(file)
         Dim selection = If(args.Length > 3, args(3), "")
         Dim context As New QDVUserAPI.CallingContext
+        AddHandler AppDomain.CurrentDomain.AssemblyResolve, Function(sender, e) LoadBeside(args(1), e.Name)
         Dim entry = Assembly.LoadFrom(Path.GetFullPath(args(1))).GetType("QDV_Macro.Startup", True).GetMethod("EntryMethod")
-        Dim arguments = entry.GetParameters().Select(Function(p) ArgumentFor(If(p.ParameterType.GetElementType(), p.ParameterType), estimate, selection, context)).ToArray()
+        Dim arguments = entry.GetParameters().Select(Function(p) ArgumentFor(If(p.ParameterType.GetElementType(), p.ParameterType), estimate, selection, context, file)).ToArray()
         entry.Invoke(Nothing, arguments)
         If context.MustCancel Then
             Console.WriteLine("The macro cancelled: the estimate is not saved.")
@@ -39,10 +40,17 @@ Module Macro
         Return 0
     End Function
 
+    ''' <summary>A library the macro needs that the host lacks, from the macro's folder (Nothing when not there).</summary>
+    Private Function LoadBeside(macro As String, name As String) As Assembly
+        Dim file = Path.Combine(Path.GetDirectoryName(Path.GetFullPath(macro)), New AssemblyName(name).Name & ".dll")
+        Return If(IO.File.Exists(file), Assembly.LoadFrom(file), Nothing)
+    End Function
+
     ''' <summary>The host's object for a parameter of the entry method, picked by its type.</summary>
-    Private Function ArgumentFor(type As Type, estimate As QdvHost.Estimate, selection As String, context As QDVUserAPI.CallingContext) As Object
+    Private Function ArgumentFor(type As Type, estimate As QdvHost.Estimate, selection As String, context As QDVUserAPI.CallingContext, file As String) As Object
         If type Is GetType(QDVUserAPI.QDVEstimate) Then Return New QDVUserAPI.QDVEstimate(estimate, selection)
-        If type Is GetType(QDVUserAPI.CallingContext) Then Return context
+        If type Is GetType(Qdv.UserApi.IEstimate) Then Return New Qdv.UserApi.Estimate(estimate, selection, file)
+        If type Is GetType(QDVUserAPI.CallingContext) OrElse type Is GetType(Qdv.UserApi.ICallingContext) Then Return context
         Throw New ArgumentException("The host has no argument of type " & type.FullName & " for the macro.")
     End Function
 

@@ -2,8 +2,10 @@
 Namespace QDVUserAPI
 
     Public Class CallingContext
+        Implements Qdv.UserApi.ICallingContext
+
         ''' <summary>Set by the macro to tell the host to drop what it did.</summary>
-        Public Property MustCancel As Boolean
+        Public Property MustCancel As Boolean Implements Qdv.UserApi.ICallingContext.MustCancel
     End Class
 
 End Namespace

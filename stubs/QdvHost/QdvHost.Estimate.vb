@@ -8,7 +8,7 @@ Imports System.Xml.Serialization
 Namespace QdvHost
 
     <XmlRoot("Estimate")>
-    Public Class Estimate
+    Partial Public Class Estimate
         Public Property GlobalVariables As New FieldSet
         <XmlElement("Item")>
         Public Property Items As New List(Of EstimateItem)

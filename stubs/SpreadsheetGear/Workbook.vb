@@ -7,6 +7,7 @@ Namespace SpreadsheetGear
 
     Public Interface IWorkbook
         ReadOnly Property Worksheets As IWorksheets
+        ReadOnly Property ActiveWorksheet As IWorksheet
         Sub Close()
         Sub SaveAs(filename As String, fileFormat As FileFormat)
     End Interface
@@ -14,7 +15,7 @@ Namespace SpreadsheetGear
     Friend Class Workbook
         Implements IWorkbook
 
-        Private ReadOnly WorkbookSet As WorkbookSet
+        Friend ReadOnly WorkbookSet As WorkbookSet
         Friend ReadOnly Book As XLWorkbook
 
         Friend Sub New(workbookSet As WorkbookSet, book As XLWorkbook)
@@ -25,6 +26,13 @@ Namespace SpreadsheetGear
         Public ReadOnly Property Worksheets As IWorksheets Implements IWorkbook.Worksheets
             Get
                 Return New Worksheets(Book)
+            End Get
+        End Property
+
+        ''' <summary>The sheet whose tab is active (kept by ClosedXML), else the first.</summary>
+        Public ReadOnly Property ActiveWorksheet As IWorksheet Implements IWorkbook.ActiveWorksheet
+            Get
+                Return New Worksheet(If(Book.Worksheets.FirstOrDefault(Function(s) s.TabActive), Book.Worksheet(1)))
             End Get
         End Property
 

@@ -1,12 +1,24 @@
-' Stand-in for the spreadsheet engine's worksheets: ClosedXML worksheets.
+' Stand-in for the spreadsheet engine's worksheets: ClosedXML worksheets, indexed from zero.
+Imports SpreadsheetGear.Shapes
+
 Namespace SpreadsheetGear
 
     Public Interface IWorksheets
+        Inherits IEnumerable(Of IWorksheet)
         Default ReadOnly Property Item(name As String) As IWorksheet
+        Default ReadOnly Property Item(index As Integer) As IWorksheet
     End Interface
 
     Public Interface IWorksheet
         ReadOnly Property Cells As IRange
+        ReadOnly Property Range As IRange
+        Property Name As String
+        ReadOnly Property Index As Integer
+        ReadOnly Property WindowInfo As IWorksheetWindowInfo
+        ReadOnly Property Shapes As IShapes
+        Sub Protect(password As String)
+        Sub Unprotect(password As String)
+        Sub CopyAfter(sheet As IWorksheet)
     End Interface
 
     Friend Class Worksheets
@@ -26,6 +38,20 @@ Namespace SpreadsheetGear
                 Return Nothing
             End Get
         End Property
+
+        Default Public ReadOnly Property Item(index As Integer) As IWorksheet Implements IWorksheets.Item
+            Get
+                Return New Worksheet(Book.Worksheet(index + 1))
+            End Get
+        End Property
+
+        Public Function GetEnumerator() As IEnumerator(Of IWorksheet) Implements IEnumerable(Of IWorksheet).GetEnumerator
+            Return Book.Worksheets.Select(Function(s) CType(New Worksheet(s), IWorksheet)).ToList().GetEnumerator()
+        End Function
+
+        Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
+            Return GetEnumerator()
+        End Function
     End Class
 
     Friend Class Worksheet
@@ -42,6 +68,54 @@ Namespace SpreadsheetGear
                 Return New Range(Sheet.AsRange())
             End Get
         End Property
+
+        Public ReadOnly Property Range As IRange Implements IWorksheet.Range
+            Get
+                Return Cells
+            End Get
+        End Property
+
+        Public Property Name As String Implements IWorksheet.Name
+            Get
+                Return Sheet.Name
+            End Get
+            Set(value As String)
+                Sheet.Name = value
+            End Set
+        End Property
+
+        Public ReadOnly Property Index As Integer Implements IWorksheet.Index
+            Get
+                Return Sheet.Position - 1
+            End Get
+        End Property
+
+        Public ReadOnly Property WindowInfo As IWorksheetWindowInfo Implements IWorksheet.WindowInfo
+            Get
+                Return New WorksheetWindowInfo(Sheet)
+            End Get
+        End Property
+
+        Public ReadOnly Property Shapes As IShapes Implements IWorksheet.Shapes
+            Get
+                Return ShapeList.For(Sheet)
+            End Get
+        End Property
+
+        ' Protecting a protected sheet leaves it as it is. A WorkbookView lets no one type into
+        ' the locked cells of a protected sheet; code still writes them.
+        Public Sub Protect(password As String) Implements IWorksheet.Protect
+            If Not Sheet.IsProtected Then Sheet.Protect(password)
+        End Sub
+
+        Public Sub Unprotect(password As String) Implements IWorksheet.Unprotect
+            If Sheet.IsProtected Then Sheet.Unprotect(password)
+        End Sub
+
+        ' Copying sheets serves the workbook generation, which the stand-in does not do yet.
+        Public Sub CopyAfter(sheet As IWorksheet) Implements IWorksheet.CopyAfter
+            Throw New NotImplementedException()
+        End Sub
     End Class
 
 End Namespace

@@ -1,0 +1,312 @@
+Imports ClosedXML.Excel
+Imports QDV_Macro
+Imports SpreadsheetGear.Windows.Forms
+
+' Runs the macro the way the host does (QdvHost's macro verb on a copy of the sample estimate):
+' a timer answers the file dialogs in turn, presses OK (or Yes) on every message box and keeps its
+' text, and runs the test's steps once the form is shown; the form is closed after them.
+Public Class DecompositionTests
+
+    ' A folder that stays: Mono's file dialog opens where the last one was left.
+    Private Shared ReadOnly Here As String = Path.GetDirectoryName(GetType(DecompositionTests).Assembly.Location)
+    Private ReadOnly Folder As String = Path.Combine(Here, "work")
+    Private ReadOnly Estimate As String = Path.Combine(Folder, "decomposition.xml")
+    Private ReadOnly Template As String = Path.Combine(Folder, "decomposition-template.xlsx")
+    Private ReadOnly Params As String = Path.Combine(Folder, "decomposition-param.xlsx")
+    ' What each file dialog is answered with: a path, or Nothing for Cancel.
+    Private ReadOnly Answers As New Queue(Of String)
+    Private ReadOnly Shown As New List(Of String)
+    Private Form As frmSources
+
+    Public Sub New()
+        If Directory.Exists(Folder) Then Directory.Delete(Folder, True)
+        Directory.CreateDirectory(Folder)
+        For Each f In Directory.GetFiles(Path.Combine(Here, "sample"))
+            File.Copy(f, Path.Combine(Folder, Path.GetFileName(f)))
+        Next
+    End Sub
+
+    Private Function Run(steps As Action) As Integer
+        Dim acted = False
+        Dim browsed As Form = Nothing
+        Dim failure As Exception = Nothing
+        Dim timer As New Timer With {.Interval = 200}
+        AddHandler timer.Tick,
+            Sub()
+                For Each f In Application.OpenForms.Cast(Of Form)().ToList()
+                    Dim text = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
+                    If text IsNot Nothing Then
+                        Shown.Add(CStr(text.GetValue(f)))
+                        All(f).OfType(Of Button)().First(Function(b) b.Text = "OK" OrElse b.Text = "Yes").PerformClick()
+                    ElseIf TypeOf f Is frmSources Then
+                        If acted OrElse Not f.Visible Then Continue For
+                        acted = True
+                        Form = CType(f, frmSources)
+                        f.BeginInvoke(Sub()
+                                          Try
+                                              steps()
+                                          Catch ex As Exception
+                                              failure = ex
+                                          End Try
+                                          If Form.Visible Then Form.Close()
+                                      End Sub)
+                    Else
+                        ' Mono's open dialog takes the typed folder first, then the file's name in it.
+                        Dim answer = If(Answers.Count > 0, Answers.Peek(), Nothing)
+                        Dim typed As String
+                        If answer Is Nothing OrElse f Is browsed OrElse f.Text.StartsWith("Sauvegarde") Then
+                            If Answers.Count > 0 Then Answers.Dequeue()
+                            typed = If(answer Is Nothing OrElse f IsNot browsed, answer, Path.GetFileName(answer))
+                        Else
+                            browsed = f
+                            typed = Path.GetDirectoryName(answer)
+                        End If
+                        If typed IsNot Nothing Then All(f).OfType(Of ComboBox)().First(Function(c) c.GetType() Is GetType(ComboBox) AndAlso c.DropDownStyle = ComboBoxStyle.DropDown).Text = typed
+                        Dim button = All(f).OfType(Of Button)().First(Function(b) If(typed Is Nothing, {"Cancel"}, {"Open", "Save"}).Contains(b.Text))
+                        f.BeginInvoke(New Action(AddressOf button.PerformClick))
+                    End If
+                Next
+            End Sub
+        timer.Start()
+        Try
+            Dim host = GetType(QDVUserAPI.QDVEstimate).Assembly.EntryPoint
+            Dim result = CInt(host.Invoke(Nothing, New Object() {New String() {"macro", GetType(Startup).Assembly.Location, Estimate}}))
+            If failure IsNot Nothing Then Throw New Exception("A step failed", failure)
+            Return result
+        Finally
+            timer.Dispose()
+        End Try
+    End Function
+
+    Private Function Open(steps As Action) As Integer
+        Answers.Enqueue(Template)
+        Return Run(steps)
+    End Function
+
+    Private Shared Function All(parent As Control) As IEnumerable(Of Control)
+        Return parent.Controls.Cast(Of Control)().SelectMany(Function(c) {c}.Concat(All(c)))
+    End Function
+
+    Private Function Find(Of T As Control)(name As String) As T
+        Return CType(All(Form).First(Function(c) c.Name = name), T)
+    End Function
+
+    ' Clicks a button, check box or radio button as the user does.
+    Private Sub Click(name As String)
+        Dim c = Find(Of Control)(name)
+        c.GetType().GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(c, {EventArgs.Empty})
+    End Sub
+
+    Private Sub Menu(strip As ContextMenuStrip, text As String)
+        strip.Items.Cast(Of ToolStripItem)().First(Function(i) i.Text = text).PerformClick()
+    End Sub
+
+    Private Function List() As String()
+        Return Find(Of ListView)("ListView1").Items.Cast(Of ListViewItem)().Select(Function(i) i.Text).ToArray()
+    End Function
+
+    ' Selects the items with these texts in the list, then picks the menu entry of the right click.
+    Private Sub Assign(category As String, ParamArray items As String())
+        Dim view = Find(Of ListView)("ListView1")
+        For Each item As ListViewItem In view.Items
+            item.Selected = items.Contains(item.Text)
+        Next
+        Menu(view.ContextMenuStrip, category)
+    End Sub
+
+    Private Function View(number As Integer) As WorkbookView
+        Return Find(Of WorkbookView)("WorkbookView" & number)
+    End Function
+
+    Private Function Mapping(cell As String) As String
+        Return View(2).ActiveWorksheet.Cells(cell).Text
+    End Function
+
+    ' Types an entry into a cell of the mapping sheet through its grid.
+    Private Sub Type(row As Integer, column As Integer, entry As String)
+        Dim grid = All(View(2)).OfType(Of DataGridView)().First()
+        grid.CurrentCell = grid(column, row - 1)
+        grid.BeginEdit(False)
+        If grid.IsCurrentCellInEditMode Then
+            grid.EditingControl.Text = entry
+            grid.EndEdit()
+        End If
+    End Sub
+
+    <Fact>
+    Public Sub CancelInTheFileDialogOpensNothing()
+        Answers.Enqueue(Nothing)
+        Dim opened = False
+        Assert.Equal(0, Run(Sub() opened = True))
+        Assert.False(opened)
+    End Sub
+
+    <Fact>
+    Public Sub OpeningListsTheMinuteItemsOfBothKindsAndFillsTheMapping()
+        Dim items As String() = Nothing, cells As String() = Nothing, shapes = 0, title = ""
+        Open(Sub()
+                 title = Form.Text
+                 items = List()
+                 shapes = View(2).ActiveWorksheet.Shapes.Count
+                 cells = {"C2", "D5", "D6", "D7", "D8", "D9", "D13", "D17", "D18", "D19", "D20", "D24", "D34", "B51", "C55", "D51", "I51"}.Select(AddressOf Mapping).ToArray()
+             End Sub)
+        Assert.Equal("Décomposition - V3.14", title)
+        Assert.Equal({"MAT non spécifiés", "MAT-01", "MAT-02", "MAT-03", "MAT-04", "MAT-05", "MO non spécifiés", "MO-01", "MO-02"}, items)
+        Assert.Equal(21, shapes)
+        ' The sheet's name; each combo's field as its position in the list (1 = none).
+        Assert.Equal({"Modele", "2", "3", "4", "6", "1", "5", "2", "3", "5", "1", "4", "1", "WBS_Item", "MO_KindID", "Client", "Description"}, cells)
+    End Sub
+
+    <Fact>
+    Public Sub ItemsGoToCategoriesAndTheSourceCanBeTheOverhead()
+        Dim second As String() = Nothing, unassigned As String() = Nothing, overhead As String() = Nothing, back As String() = Nothing
+        Open(Sub()
+                 Assign("2ème colonne à décomposer", "MAT-01", "MAT-02")
+                 Find(Of Elegant.Ui.ComboBox)("ComboBox1").SelectedIndex = 2
+                 second = List()
+                 Assign("Non attribué", "MAT-02")
+                 Find(Of Elegant.Ui.ComboBox)("ComboBox1").SelectedIndex = 0
+                 unassigned = List()
+                 Click("rbtEnvironnement")
+                 overhead = List()
+                 Click("rbtMinutes")
+                 back = List()
+             End Sub)
+        Assert.Equal({"MAT-01", "MAT-02"}, second)
+        Assert.Contains("MAT-02", unassigned)
+        Assert.DoesNotContain("MAT-01", unassigned)
+        ' Rows kept from the MATERIAL and WORKFORCE sheets, not their group rows nor the template sheet.
+        Assert.Equal({"EQ-01", "EQ-02", "MAT non spécifiés", "MO non spécifiés", "MO-03", "MO-04"}, overhead)
+        Assert.Contains("MAT-01", back)
+    End Sub
+
+    <Fact>
+    Public Sub ScopeSelectsTasksByTheMenuAndSaysHowManyWereKept()
+        ' One chapter over 300 tasks.
+        Dim tasks = Enumerable.Range(1, 300).Select(Function(i) <Item HexID=<%= i.ToString("X4") %>><Field Name="WBS_Item"><%= i %></Field></Item>)
+        Dim wbs = <Estimate><Item HexID="F000"><Field Name="WBS_Item">C</Field><%= tasks %></Item></Estimate>
+        wbs.Save(Estimate)
+        Dim counts As New List(Of Integer), labels As New List(Of String)
+        Open(Sub()
+                 Dim view = Find(Of ListView)("ListView1")
+                 Click("btnSelection")
+                 counts.Add(view.SelectedIndices.Count)
+                 Menu(view.ContextMenuStrip, "Valider la sélection")
+                 labels.Add(Find(Of Label)("lblPortee").Text)
+                 Click("btnSelection")
+                 Menu(view.ContextMenuStrip, "Ne rien sélectionner")
+                 Menu(view.ContextMenuStrip, "Valider la sélection")
+                 labels.Add(Find(Of Label)("lblPortee").Text)
+                 view.Items(100).Selected = True
+                 Menu(view.ContextMenuStrip, "Sélectionner les 250 postes suivants")
+                 counts.Add(view.SelectedIndices.Count)
+                 counts.Add(view.SelectedIndices(0))
+                 Click("btnSelection")
+                 labels.Add(Find(Of Label)("lblPortee").Text)
+             End Sub)
+        ' All selects the tasks among the first 251 rows; the next 250 run from the picked row on.
+        Assert.Equal({250, 201, 100}, counts)
+        Assert.Equal({"Un ou plusieurs postes", "Aucun poste de sélectionné", "Un ou plusieurs postes"}, labels)
+    End Sub
+
+    <Fact>
+    Public Sub EditionLinksTemplateCellsAndTheMappingSheetTakesItsEntries()
+        Dim links As New List(Of String), menus As String() = Nothing, marks As New List(Of String), fill = ""
+        Open(Sub()
+                 Click("chkEdit")
+                 Dim template = View(1).ActiveWorksheet
+                 For Each pair In {"C5 C2", "C3 $11:$11", "C17 $A:$A", "A5 C4", "C2 C4"}
+                     View(2).ActiveWorksheet.Cells(pair.Split(" "c)(0)).Select()
+                     template.Cells(pair.Split(" "c)(1)).Select()
+                 Next
+                 links.AddRange({"C5", "C3", "C17", "A5", "C2"}.Select(AddressOf Mapping))
+                 All(View(1)).OfType(Of TabControl)().First().SelectedIndex = 0
+                 links.Add(Mapping("SheetName"))
+                 View(2).ActiveWorksheet.Cells("C5").Select()
+                 View(2).GetType().GetMethod("OnKeyDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(View(2), {New KeyEventArgs(Keys.Delete)})
+                 links.Add(Mapping("C5"))
+                 Type(26, 0, "Main d'oeuvre")
+                 menus = {Find(Of ListView)("ListView1").ContextMenuStrip.Items(2).Text, CStr(Find(Of Elegant.Ui.ComboBox)("ComboBox1").Items(1))}
+                 For Each entry In {"", "", "150", "12"}
+                     Type(If(entry = "", 26, 39), 3, entry)
+                     marks.Add(Mapping(If(entry = "", "D26", "D39")))
+                 Next
+                 Click("CheckBox2")
+                 fill = View(2).ActiveWorksheet.Shapes(16).ControlFormat.ListFillRange
+             End Sub)
+        Assert.Equal({"$C$2", "$11:$11", "$A:$A", "Item (nom de la feuille)", "Modele", "Garde", ""}, links)
+        Assert.Equal({"Main d'oeuvre", "Main d'oeuvre"}, menus)
+        ' A mark cell cycles X, XX; a coefficient outside -100..100 is refused.
+        Assert.Equal({"X", "XX", "0", "12"}, marks)
+        Assert.Equal(2, Shown.Count)
+        Assert.StartsWith("L'emploi du double 'X'", Shown(0))
+        Assert.StartsWith("Vous pouvez entrer une valeur décimale", Shown(1))
+        Assert.StartsWith("I50:I", fill)
+    End Sub
+
+    <Fact>
+    Public Sub SavedParametersAreReadBackWithTheirCategories()
+        Dim afterCancel = 0, restored As String() = Nothing
+        Open(Sub()
+                 Assign("3ème colonne à décomposer", "MO-01")
+                 Answers.Enqueue(Nothing)
+                 Click("btnSave")
+                 afterCancel = Shown.Count + Directory.GetFiles(Folder).Length + Directory.GetFiles(Environment.CurrentDirectory, "decomposition-param*").Length
+                 Answers.Enqueue(Params)
+                 Click("btnSave")
+                 Click("rbtMinutes")
+                 Answers.Enqueue(Params)
+                 Click("btnLoad")
+                 Find(Of Elegant.Ui.ComboBox)("ComboBox1").SelectedIndex = 3
+                 restored = List()
+             End Sub)
+        ' A cancelled save writes nothing, here or in the current folder.
+        Assert.Equal(3, afterCancel)
+        Assert.Equal({"MO-01"}, restored)
+        Assert.Single(Shown)
+        Assert.StartsWith("Le fichier " & Params & " a été lu correctement", Shown(0))
+    End Sub
+
+    <Fact>
+    Public Sub ReadRefusesAWorkbookWithoutParametersAndOpenReplacesTheTemplate()
+        Dim other = Path.Combine(Folder, "autre.xlsx")
+        Using book As New XLWorkbook()
+            book.AddWorksheet("Autre")
+            book.SaveAs(other)
+        End Using
+        Dim names As New List(Of String)
+        Open(Sub()
+                 Answers.Enqueue(Template)
+                 Click("btnLoad")
+                 names.Add(Mapping("SheetName"))
+                 Answers.Enqueue(other)
+                 Click("btnOpen")
+                 names.Add(View(1).ActiveSheet.Name)
+                 names.Add(Mapping("SheetName"))
+             End Sub)
+        Assert.Equal({"Le fichier " & Template & " n'est pas un fichier de paramètres." & vbCrLf & vbCrLf & "Vérifiez svp."}, Shown)
+        Assert.Equal({"Modele", "Autre", "Autre"}, names)
+    End Sub
+
+    <Fact>
+    Public Sub HoversShowTheirTextsAndCloseAsksBeforeDroppingChanges()
+        Dim visible As New List(Of Boolean)
+        Dim result = Open(Sub()
+                              For Each pair In {"btnInfo lblText", "btnApropos lblApropos"}
+                                  Dim button = Find(Of Control)(pair.Split(" "c)(0))
+                                  For Each hover In {"OnMouseHover", "OnMouseLeave"}
+                                      button.GetType().GetMethod(hover, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(button, {EventArgs.Empty})
+                                      visible.Add(Find(Of Label)(pair.Split(" "c)(1)).Visible)
+                                  Next
+                              Next
+                              Click("chkEdit")
+                              View(2).ActiveWorksheet.Cells("C6").Select()
+                              View(1).ActiveWorksheet.Cells("C3").Select()
+                              Click("btnClose")
+                          End Sub)
+        Assert.Equal({True, False, True, False}, visible)
+        Assert.Equal({"Vous n'avez pas enregistré vos dernières modifications." & vbCrLf & vbCrLf & "Etes-vous sûr de vouloir quitter ?"}, Shown)
+        ' Fermer cancels the macro: the host keeps the estimate as it was.
+        Assert.Equal(1, result)
+    End Sub
+End Class
