@@ -1,13 +1,17 @@
 ' Stand-in for the control set's licence holder (Elegant.Ui.RibbonLicenser). It accepts no key: a
 ' key set here is dropped, and nothing reads one.
-Public NotInheritable Class RibbonLicenser
+Namespace Elegant.Ui
 
-    Public Shared Property LicenseKey As String
-        Get
-            Return Nothing
-        End Get
-        Set(value As String)
-        End Set
-    End Property
+    Public NotInheritable Class RibbonLicenser
 
-End Class
+        Public Shared Property LicenseKey As String
+            Get
+                Return Nothing
+            End Get
+            Set(value As String)
+            End Set
+        End Property
+
+    End Class
+
+End Namespace

@@ -53,8 +53,7 @@ Namespace QdvHost
             problems = Nothing
             Dim estimate = QdvHost.Estimate.Load(FullName)
             Try
-                Dim entry = Assembly.Load(File.ReadAllBytes(assemblyPath)).GetType("QDV_Macro.Startup", True).GetMethod("EntryMethod")
-                entry.Invoke(Nothing, entry.GetParameters().Select(Function(p) Macro.ArgumentFor(If(p.ParameterType.GetElementType(), p.ParameterType), estimate, "", CType(context, QDVUserAPI.CallingContext))).ToArray())
+                Macro.CallEntryMethod(Assembly.Load(File.ReadAllBytes(assemblyPath)), estimate, "", CType(context, QDVUserAPI.CallingContext), FullName)
             Catch ex As Exception
                 problems = {If(TypeOf ex Is TargetInvocationException, ex.InnerException, ex).Message}
             End Try
