@@ -219,8 +219,11 @@ Namespace SpreadsheetGear
             End Get
         End Property
 
+        ' Whole rows take the fill as their own style, as the engine does.
         Public ReadOnly Property Interior As IInterior Implements IRange.Interior
             Get
+                Dim rows As IXLRangeAddress = XlRange.RangeAddress
+                If XlRange.IsEntireRow() Then Return New Interior(XlRange.Worksheet.Rows(rows.FirstAddress.RowNumber, rows.LastAddress.RowNumber).Style.Fill)
                 Return New Interior(XlRange.Style.Fill)
             End Get
         End Property
@@ -247,22 +250,57 @@ Namespace SpreadsheetGear
             RaiseEvent Selected(Me)
         End Sub
 
-        ' Row insertion and deletion, copying and goal seeking serve the workbook generation, which
-        ' the stand-in does not do yet.
+        ' Rows as wide as the range (whole rows for an EntireRow) are inserted above it, shifting the
+        ' cells below down; ClosedXML adjusts the formulas that refer to the moved cells.
         Public Sub Insert() Implements IRange.Insert
-            Throw New NotImplementedException()
+            XlRange.InsertRowsAbove(XlRange.RowCount())
         End Sub
 
+        ' Whole rows shift the cells below up, whole columns those on the right left; a block shifts
+        ' up when it is wider than tall, else left. ClosedXML adjusts the formulas.
         Public Sub Delete() Implements IRange.Delete
-            Throw New NotImplementedException()
+            Dim up As Boolean = Not XlRange.IsEntireColumn() AndAlso (XlRange.IsEntireRow() OrElse XlRange.ColumnCount() > XlRange.RowCount())
+            XlRange.Delete(If(up, XLShiftDeletedCells.ShiftCellsUp, XLShiftDeletedCells.ShiftCellsLeft))
         End Sub
 
+        ' All copies values, formulas (their relative references moved with them) and formats to
+        ' the block starting at the destination's first cell; Values copies what the cells show
+        ' now, formulas calculated (the source's blank cells are left out).
         Public Sub Copy(destination As IRange, pasteType As PasteType, pasteOperation As PasteOperation, skipBlanks As Boolean, transpose As Boolean) Implements IRange.Copy
-            Throw New NotImplementedException()
+            Dim target As IXLCell = CType(destination, Range).XlRange.FirstCell()
+            If pasteType = PasteType.All Then
+                XlRange.CopyTo(target)
+                Return
+            End If
+            Dim first As IXLAddress = XlRange.RangeAddress.FirstAddress
+            Dim values = XlRange.CellsUsed().Select(Function(c) (c.Address, c.Value)).ToList()
+            For Each copied In values
+                target.CellBelow(copied.Address.RowNumber - first.RowNumber).CellRight(copied.Address.ColumnNumber - first.ColumnNumber).Value = copied.Value
+            Next
         End Sub
 
+        ' Changes the changing cell until this cell's formula, calculated again at each try, gives
+        ' the goal within 0.001: the secant method from the cell's value, up to 100 tries. The
+        ' changing cell keeps its last try; False when the goal was not reached.
         Public Function GoalSeek(goal As Double, changingCell As IRange) As Boolean Implements IRange.GoalSeek
-            Throw New NotImplementedException()
+            Dim changing As IXLCell = CType(changingCell, Range).XlRange.FirstCell()
+            Dim gap = Function(x As Double) As Double
+                          changing.Value = x
+                          Dim result As XLCellValue = XlRange.FirstCell().Value
+                          Return If(result.IsUnifiedNumber, result.GetUnifiedNumber() - goal, Double.NaN)
+                      End Function
+            Dim x0 As Double = If(changing.Value.IsUnifiedNumber, changing.Value.GetUnifiedNumber(), 0)
+            Dim x1 As Double = x0 + Math.Max(Math.Abs(x0) / 100, 1)
+            Dim f0 As Double = gap(x0)
+            If Math.Abs(f0) <= 0.001 Then Return True
+            For i As Integer = 1 To 100
+                Dim f1 As Double = gap(x1)
+                If Math.Abs(f1) <= 0.001 Then Return True
+                If Double.IsNaN(f0) OrElse Double.IsNaN(f1) OrElse f1 = f0 Then Return False
+                Dim x2 As Double = x1 - f1 * (x1 - x0) / (f1 - f0)
+                x0 = x1 : f0 = f1 : x1 = x2
+            Next
+            Return False
         End Function
     End Class
 

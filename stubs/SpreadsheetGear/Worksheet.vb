@@ -46,7 +46,12 @@ Namespace SpreadsheetGear
         End Property
 
         Public Function GetEnumerator() As IEnumerator(Of IWorksheet) Implements IEnumerable(Of IWorksheet).GetEnumerator
-            Return Book.Worksheets.Select(Function(s) CType(New Worksheet(s), IWorksheet)).ToList().GetEnumerator()
+            Return InTabOrder(Book).Select(Function(s) CType(New Worksheet(s), IWorksheet)).ToList().GetEnumerator()
+        End Function
+
+        ''' <summary>The sheets in tab order; ClosedXML lists them in the order they were added.</summary>
+        Friend Shared Function InTabOrder(book As XLWorkbook) As IEnumerable(Of IXLWorksheet)
+            Return book.Worksheets.OrderBy(Function(s) s.Position)
         End Function
 
         Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
@@ -112,10 +117,20 @@ Namespace SpreadsheetGear
             If Sheet.IsProtected Then Sheet.Unprotect(password)
         End Sub
 
-        ' Copying sheets serves the workbook generation, which the stand-in does not do yet.
+        ' The copy goes right after the given sheet, named as spreadsheet programs name copies:
+        ' "Name (2)", or the next number free in the workbook.
         Public Sub CopyAfter(sheet As IWorksheet) Implements IWorksheet.CopyAfter
-            Throw New NotImplementedException()
+            Dim number As Integer = 2
+            Do While Me.Sheet.Workbook.Worksheets.Contains(CopyName(number))
+                number += 1
+            Loop
+            Me.Sheet.CopyTo(CopyName(number), CType(sheet, Worksheet).Sheet.Position + 1)
         End Sub
+
+        Private Function CopyName(number As Integer) As String
+            Dim suffix As String = " (" & number & ")"
+            Return Sheet.Name.Substring(0, Math.Min(Sheet.Name.Length, 31 - suffix.Length)) & suffix
+        End Function
     End Class
 
 End Namespace

@@ -16,6 +16,9 @@ Public Class DecompositionTests
     ' What each file dialog is answered with: a path, or Nothing for Cancel.
     Private ReadOnly Answers As New Queue(Of String)
     Private ReadOnly Shown As New List(Of String)
+    Private ReadOnly Saved As String = Path.Combine(Folder, "genere.xlsx")
+    ' The items selected in the host's view (HexIDs), "" for none.
+    Private Selection As String = ""
     Private Form As frmSources
 
     Public Sub New()
@@ -51,10 +54,11 @@ Public Class DecompositionTests
                                           If Form.Visible Then Form.Close()
                                       End Sub)
                     Else
-                        ' Mono's open dialog takes the typed folder first, then the file's name in it.
+                        ' Mono's open dialog takes the typed folder first, then the file's name in it; a save
+                        ' dialog takes the whole path.
                         Dim answer = If(Answers.Count > 0, Answers.Peek(), Nothing)
                         Dim typed As String
-                        If answer Is Nothing OrElse f Is browsed OrElse f.Text.StartsWith("Sauvegarde") Then
+                        If answer Is Nothing OrElse f Is browsed OrElse All(f).Any(Function(b) b.Text = "Save") Then
                             If Answers.Count > 0 Then Answers.Dequeue()
                             typed = If(answer Is Nothing OrElse f IsNot browsed, answer, Path.GetFileName(answer))
                         Else
@@ -70,7 +74,7 @@ Public Class DecompositionTests
         timer.Start()
         Try
             Dim host = GetType(QDVUserAPI.QDVEstimate).Assembly.EntryPoint
-            Dim result = CInt(host.Invoke(Nothing, New Object() {New String() {"macro", GetType(Startup).Assembly.Location, Estimate}}))
+            Dim result = CInt(host.Invoke(Nothing, New Object() {New String() {"macro", GetType(Startup).Assembly.Location, Estimate, Selection}}))
             If failure IsNot Nothing Then Throw New Exception("A step failed", failure)
             Return result
         Finally
@@ -132,6 +136,38 @@ Public Class DecompositionTests
             grid.EndEdit()
         End If
     End Sub
+
+    ' Maps the sample template in Edition as a user does (row 11 to duplicate, the task's item,
+    ' description, unit, unit price and quantity, the minute columns A to D, E marked X and F to
+    ' break down, the total in H), then sorts the labour items into E and the materials into F.
+    Private Sub Prepare()
+        Click("chkEdit")
+        For Each pair In {"C3 $11:$11", "C5 C2", "C6 C3", "C7 C5", "C8 C6", "C13 C4", "C15 $H:$H", "C17 $A:$A", "C18 $B:$B", "C19 $D:$D", "C24 $C:$C", "C26 $E:$E", "C27 $F:$F"}
+            View(2).ActiveWorksheet.Cells(pair.Split(" "c)(0)).Select()
+            View(1).ActiveWorksheet.Cells(pair.Split(" "c)(1)).Select()
+        Next
+        Type(26, 3, "")
+        ' The form refills the category filter when it reads the labels, so the filter starts
+        ' empty: the user picks "Non attribué" to see the items left.
+        Find(Of Elegant.Ui.ComboBox)("ComboBox1").SelectedIndex = 0
+        Assign("1ère colonne à décomposer", List().Where(Function(i) i.StartsWith("MO")).ToArray())
+        Assign("2ème colonne à décomposer", List().Where(Function(i) i.StartsWith("MAT")).ToArray())
+    End Sub
+
+    ' Generates and saves as the user does (the dialog answered with Saved, Yes to open the file), then
+    ' reads the saved sheet back.
+    Private Function Generate(sheet As String) As IXLWorksheet
+        Open(Sub()
+                 Prepare()
+                 Answers.Enqueue(Saved)
+                 Click("btnRun")
+             End Sub)
+        Return New XLWorkbook(Saved).Worksheet(sheet)
+    End Function
+
+    Private Shared Function Numbers(sheet As IXLWorksheet, range As String) As Double()
+        Return sheet.Range(range).Cells().Select(Function(c) Math.Round(c.Value.GetNumber(), 6)).ToArray()
+    End Function
 
     <Fact>
     Public Sub CancelInTheFileDialogOpensNothing()
@@ -308,5 +344,84 @@ Public Class DecompositionTests
         Assert.Equal({"Vous n'avez pas enregistré vos dernières modifications." & vbCrLf & vbCrLf & "Etes-vous sûr de vouloir quitter ?"}, Shown)
         ' Fermer cancels the macro: the host keeps the estimate as it was.
         Assert.Equal(1, result)
+    End Sub
+
+    <Fact>
+    Public Sub GenerateBreaksEachTaskDownOnItsSheetAndOpensTheFile()
+        Dim console As New StringWriter, out = System.Console.Out
+        System.Console.SetOut(console)
+        Dim sheet As IXLWorksheet
+        Try
+            sheet = Generate("1.2")
+        Finally
+            System.Console.SetOut(out)
+        End Try
+        Assert.Equal({"Le fichier " & Saved & " a été enregistré correctement" & vbCrLf & "Voulez vous l'ouvrir ?"}, Shown)
+        Assert.Contains("Excel stand-in: opened " & Saved & ", sheets Garde, Modele, 1.1, 1.2, 2", console.ToString())
+        Assert.Equal({"1.2", "Murs", "40", "m2", "Parpaings", "Pose", "Mortier"}, {"C2", "C3", "C4", "C5", "A11", "A12", "A13"}.Select(Function(c) sheet.Cell(c).GetFormattedString()))
+        ' Labour in E, materials in F, each row's total H on its minute price D: Pose's forced 36 for
+        ' 0.75 h at 45 is reached on E (48); the sheet's total is the task's unit price.
+        Assert.Equal({0, 2.5, 48, 0, 0, 50}, Numbers(sheet, "E11:F13"))
+        Assert.Equal(Numbers(sheet, "D11:D13"), Numbers(sheet, "H11:H13"))
+        Assert.Equal("Total", sheet.Cell("A17").GetString())
+        Assert.Equal({62.25}, Numbers(sheet, "H17"))
+    End Sub
+
+    <Fact>
+    Public Sub EachFailingCheckStopsTheGenerationWithItsMessage()
+        Open(Sub()
+                 Prepare()
+                 Type(39, 3, "12")
+                 Click("btnRun")
+                 Click("chkEdit")
+                 Type(39, 3, "0")
+                 View(2).ActiveWorksheet.Shapes(17).ControlFormat.ListIndex = 1
+                 Click("btnRun")
+                 View(2).ActiveWorksheet.Shapes(17).ControlFormat.ListIndex = 0
+                 Find(Of Elegant.Ui.ComboBox)("ComboBox1").SelectedIndex = 1
+                 Assign("Non attribué", "MO-02")
+                 Click("btnRun")
+             End Sub)
+        Assert.Equal({"La cellule de destination du 1er coefficient n'est pas renseignée", "Le 1er paramètre général n'est pas renseigné",
+                      "Il reste des Items non attribués à une liste"}.Select(Function(m) m & vbCrLf & vbCrLf & "Vérifier s'il vous plait"), Shown)
+        Assert.False(File.Exists(Saved))
+    End Sub
+
+    <Fact>
+    Public Sub ATaskPricedByTotalShowsItsRowsPerUnitOfTheTask()
+        Selection = "0002"
+        Dim sheet = Generate("1.1")
+        ' 12 m3 priced for the whole quantity: the quantities are divided by 12, so are the totals.
+        Assert.Equal({Math.Round(10 / 12, 6), 1, Math.Round(100 / 12, 6)}, Numbers(sheet, "C11:C13"))
+        Assert.Equal(Numbers(sheet, "D11:D13").Select(Function(d) Math.Round(d / 12, 6)), Numbers(sheet, "H11:H13"))
+        Assert.Equal({150.0}, Numbers(sheet, "H17"))
+    End Sub
+
+    <Fact>
+    Public Sub GroupedMinuteRowsCollapseIntoTheirHeader()
+        Selection = "0004"
+        Dim sheet = Generate("2")
+        ' The header keeps the sums of its detail rows' columns; the balancing row follows it.
+        Assert.Equal({"Enduit projeté", "Ens", ""}, {"A11", "B11", "A12"}.Select(Function(c) sheet.Cell(c).GetFormattedString()))
+        Assert.Equal({40, 10}, Numbers(sheet, "E11:F11"))
+        Assert.DoesNotContain(sheet.CellsUsed(), Function(c) {"Enduit", "Application"}.Contains(c.GetFormattedString()))
+    End Sub
+
+    <Fact>
+    Public Sub ACancelledSaveLeavesTheWorkbookToBeSavedAgain()
+        Selection = "0004"
+        Dim caption = ""
+        Open(Sub()
+                 Prepare()
+                 Answers.Enqueue(Nothing)
+                 Click("btnRun")
+                 caption = Find(Of Control)("btnRun").Text
+                 Answers.Enqueue(Saved)
+                 Click("btnRun")
+             End Sub)
+        Assert.Equal("Enregistrer fichier sous ...", caption)
+        ' Saved as it stands, not generated again.
+        Assert.Equal({"Le fichier " & Saved & " a été enregistré correctement"}, Shown)
+        Assert.Equal({"Garde", "Modele", "2"}, New XLWorkbook(Saved).Worksheets.Select(Function(s) s.Name))
     End Sub
 End Class

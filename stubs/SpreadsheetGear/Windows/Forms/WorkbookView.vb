@@ -123,16 +123,18 @@ Namespace SpreadsheetGear.Windows.Forms
         Public Sub GetLock()
         End Sub
 
-        ''' <summary>Shows what code changed while it held the lock.</summary>
+        ''' <summary>Shows what code changed while it held the lock, sheets added, removed or
+        ''' renamed too.</summary>
         Public Sub ReleaseLock()
-            RefreshSheet()
+            Dim names As IEnumerable(Of String) = If(WorkbookSet.ActiveWorkbook Is Nothing, {}, Worksheets.InTabOrder(WorkbookSet.ActiveWorkbook.Book).Select(Function(s) s.Name))
+            If names.SequenceEqual(SheetTabs.TabPages.Cast(Of TabPage)().Select(Function(t) t.Text)) Then RefreshSheet() Else ShowActiveWorkbook()
         End Sub
 
         Private Sub ShowActiveWorkbook()
             Busy = True
             SheetTabs.TabPages.Clear()
             If WorkbookSet.ActiveWorkbook IsNot Nothing Then
-                Dim sheets As IXLWorksheets = WorkbookSet.ActiveWorkbook.Book.Worksheets
+                Dim sheets As IEnumerable(Of IXLWorksheet) = Worksheets.InTabOrder(WorkbookSet.ActiveWorkbook.Book)
                 For Each s As IXLWorksheet In sheets
                     SheetTabs.TabPages.Add(s.Name)
                 Next
@@ -254,8 +256,10 @@ Namespace SpreadsheetGear.Windows.Forms
             If Sheet IsNot Nothing Then SelectRange(New Range(Sheet.Column(e.ColumnIndex + 1).AsRange()))
         End Sub
 
-        Private Sub Grid_RowHeaderMouseClick(sender As Object, e As DataGridViewCellMouseEventArgs) Handles Grid.RowHeaderMouseClick
-            If Sheet IsNot Nothing Then SelectRange(New Range(Sheet.Row(e.RowIndex + 1).AsRange()))
+        ' Mono's grid raises no RowHeaderMouseClick: the click is tested for a row heading here.
+        Private Sub Grid_MouseClick(sender As Object, e As MouseEventArgs) Handles Grid.MouseClick
+            Dim hit As DataGridView.HitTestInfo = Grid.HitTest(e.X, e.Y)
+            If Sheet IsNot Nothing AndAlso hit.Type = DataGridViewHitTestType.RowHeader Then SelectRange(New Range(Sheet.Row(hit.RowIndex + 1).AsRange()))
         End Sub
 
         ' Shows a range of the shown sheet as the selection and raises RangeSelectionChanged with it.
