@@ -17,8 +17,8 @@ Namespace SpreadsheetGear
     End Enum
 
     Public Interface IValidation
-        Property ErrorMessage As String
-        Property InputMessage As String
+        WriteOnly Property ErrorMessage As String
+        WriteOnly Property InputMessage As String
         Sub Delete()
         Sub Add(type As ValidationType, alertStyle As ValidationAlertStyle, validationOperator As ValidationOperator, formula1 As String, formula2 As String)
     End Interface
@@ -32,19 +32,13 @@ Namespace SpreadsheetGear
             Me.XlRange = xlRange
         End Sub
 
-        Public Property ErrorMessage As String Implements IValidation.ErrorMessage
-            Get
-                Return XlRange.GetDataValidation().ErrorMessage
-            End Get
+        Public WriteOnly Property ErrorMessage As String Implements IValidation.ErrorMessage
             Set(value As String)
                 XlRange.GetDataValidation().ErrorMessage = value
             End Set
         End Property
 
-        Public Property InputMessage As String Implements IValidation.InputMessage
-            Get
-                Return XlRange.GetDataValidation().InputMessage
-            End Get
+        Public WriteOnly Property InputMessage As String Implements IValidation.InputMessage
             Set(value As String)
                 XlRange.GetDataValidation().InputMessage = value
             End Set

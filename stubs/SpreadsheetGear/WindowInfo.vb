@@ -9,7 +9,7 @@ Namespace SpreadsheetGear
     End Interface
 
     Public Interface IWorksheetWindowInfo
-        Property DisplayHeadings As Boolean
+        WriteOnly Property DisplayHeadings As Boolean
         Function ColumnToPoints(column As Double) As Double
         Function RowToPoints(row As Double) As Double
     End Interface
@@ -23,10 +23,7 @@ Namespace SpreadsheetGear
             Me.Sheet = sheet
         End Sub
 
-        Public Property DisplayHeadings As Boolean Implements IWorksheetWindowInfo.DisplayHeadings
-            Get
-                Return Sheet.ShowRowColHeaders
-            End Get
+        Public WriteOnly Property DisplayHeadings As Boolean Implements IWorksheetWindowInfo.DisplayHeadings
             Set(value As Boolean)
                 Sheet.ShowRowColHeaders = value
             End Set

@@ -97,11 +97,7 @@ Namespace SpreadsheetGear.Windows.Forms
         ' The state is either a whole .xlsx file in base64 (which starts with the zip signature,
         ' "UEsDB") or the sheet names of a blank workbook separated by "/" (a character no sheet
         ' name holds). Setting it replaces the books of the set.
-        Public Property WorkbookSetState As String
-            Get
-                If WorkbookSet.ActiveWorkbook Is Nothing Then Return ""
-                Return String.Join("/", WorkbookSet.ActiveWorkbook.Book.Worksheets.Select(Function(s) s.Name))
-            End Get
+        Public WriteOnly Property WorkbookSetState As String
             Set(value As String)
                 Do While WorkbookSet.Books.Count > 0
                     WorkbookSet.Books(0).Close()
