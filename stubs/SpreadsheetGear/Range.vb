@@ -48,9 +48,8 @@ Namespace SpreadsheetGear
         Function GoalSeek(goal As Double, changingCell As IRange) As Boolean
     End Interface
 
-    ''' <summary>The defined name of a range; its text is "" when no name covers exactly that range.</summary>
+    ''' <summary>The defined name of a range, read as its text (ToString): "" when no name covers exactly that range.</summary>
     Public Interface IName
-        ReadOnly Property Name As String
     End Interface
 
     Friend Class Range
@@ -307,7 +306,7 @@ Namespace SpreadsheetGear
     Friend Class DefinedName
         Implements IName
 
-        Public ReadOnly Property Name As String Implements IName.Name
+        Private ReadOnly Name As String
 
         Friend Sub New(name As String)
             Me.Name = name
