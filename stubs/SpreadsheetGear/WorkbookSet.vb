@@ -22,14 +22,19 @@ Namespace SpreadsheetGear
         Implements IWorkbookSet, IWorkbooks
 
         Friend ReadOnly Books As New List(Of Workbook)
-        ' The book opened last is the active one; a view shows it.
-        Friend ActiveWorkbook As Workbook
         ' Raised when the books or their calculated values change, so a view can redraw.
         Friend Event Changed()
 
         ' ClosedXML calculates a formula when its value is read; these two settings are only kept.
         Public Property BackgroundCalculation As Boolean Implements IWorkbookSet.BackgroundCalculation
         Public Property Calculation As Calculation = Calculation.Automatic Implements IWorkbookSet.Calculation
+
+        ''' <summary>The book opened last; a view shows it.</summary>
+        Friend ReadOnly Property ActiveWorkbook As Workbook
+            Get
+                Return Books.LastOrDefault()
+            End Get
+        End Property
 
         Public ReadOnly Property Workbooks As IWorkbooks Implements IWorkbookSet.Workbooks
             Get
@@ -42,15 +47,14 @@ Namespace SpreadsheetGear
         End Function
 
         Friend Function Add(book As XLWorkbook) As Workbook
-            ActiveWorkbook = New Workbook(Me, book)
-            Books.Add(ActiveWorkbook)
+            Dim added As New Workbook(Me, book)
+            Books.Add(added)
             RaiseEvent Changed()
-            Return ActiveWorkbook
+            Return added
         End Function
 
         Friend Sub Remove(book As Workbook)
             Books.Remove(book)
-            ActiveWorkbook = Books.LastOrDefault()
             RaiseEvent Changed()
         End Sub
 

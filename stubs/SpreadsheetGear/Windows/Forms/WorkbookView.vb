@@ -58,7 +58,6 @@ Namespace SpreadsheetGear.Windows.Forms
                 RemoveHandler WorkbookSet.Changed, AddressOf ShowActiveWorkbook
                 WorkbookSet = book.WorkbookSet
                 AddHandler WorkbookSet.Changed, AddressOf ShowActiveWorkbook
-                WorkbookSet.ActiveWorkbook = book
                 ShowActiveWorkbook()
                 RaiseEvent ActiveTabChanged(Me, New ActiveTabChangedEventArgs())
                 RaiseSelection()
