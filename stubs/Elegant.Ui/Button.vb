@@ -8,12 +8,9 @@ Namespace Elegant.Ui
             SmallImages = New ButtonImages(Me)
         End Sub
 
-        Public Shadows Property FlatStyle As FlatStyle
-            Get
-                Return If(MyBase.FlatStyle = System.Windows.Forms.FlatStyle.Flat, FlatStyle.Flat, FlatStyle.Standard)
-            End Get
+        Public Shadows WriteOnly Property FlatStyle As FlatStyle
             Set(value As FlatStyle)
-                MyBase.FlatStyle = If(value = FlatStyle.Flat, System.Windows.Forms.FlatStyle.Flat, System.Windows.Forms.FlatStyle.Standard)
+                MyBase.FlatStyle = If(value = Elegant.Ui.FlatStyle.Flat, System.Windows.Forms.FlatStyle.Flat, System.Windows.Forms.FlatStyle.Standard)
             End Set
         End Property
 

@@ -4,10 +4,7 @@ Namespace Elegant.Ui
     Public Class ComboBox
         Inherits System.Windows.Forms.ComboBox
 
-        Public Property Editable As Boolean
-            Get
-                Return DropDownStyle <> ComboBoxStyle.DropDownList
-            End Get
+        Public WriteOnly Property Editable As Boolean
             Set(value As Boolean)
                 DropDownStyle = If(value, ComboBoxStyle.DropDown, ComboBoxStyle.DropDownList)
             End Set
