@@ -25,20 +25,21 @@ Namespace Qdv.UserApi
         End Property
 
         ''' <summary>The items of Scope (comma separated HexIDs of branches; "" is the selection in the host's
-        ''' view, or the whole WBS when nothing is selected) in WBS order, chapters included; WithSubItems adds
-        ''' the items under them (for the whole WBS, its top items alone are its branches).</summary>
+        ''' view, or the whole WBS when nothing is selected) in WBS order with the items under them, as the
+        ''' estimate model picks them (ItemsInScope); the macros always ask WithSubItems, the only form given.</summary>
         Public Function GetTasksForScope(Scope As String, WithSubItems As Boolean) As List(Of ITask) Implements IWbs.GetTasksForScope
-            Dim roots = If(Scope = "", Selection, Scope).Split(","c).Select(Function(id) id.Trim()).Where(Function(id) id <> "").ToList()
+            If Not WithSubItems Then Throw New NotImplementedException()
+            Dim inScope = Estimate.ItemsInScope(If(Scope = "", Selection, Scope))
             Dim result As New List(Of ITask)
-            Collect(Estimate.Items, 1, roots, roots.Count = 0, WithSubItems, result)
+            Collect(Estimate.Items, 1, inScope, result)
             Return result
         End Function
 
-        Private Shared Sub Collect(items As List(Of QdvHost.EstimateItem), depth As Integer, roots As List(Of String), inBranch As Boolean, withSubItems As Boolean, result As List(Of ITask))
+        ' Walks the WBS for each item's depth, 1 for its top items.
+        Private Shared Sub Collect(items As List(Of QdvHost.EstimateItem), depth As Integer, inScope As List(Of QdvHost.EstimateItem), result As List(Of ITask))
             For Each item In items
-                Dim isRoot = roots.Contains(item.HexID) OrElse (roots.Count = 0 AndAlso depth = 1)
-                If isRoot OrElse (inBranch AndAlso withSubItems) Then result.Add(New Task(item, depth))
-                Collect(item.Items, depth + 1, roots, isRoot OrElse inBranch, withSubItems, result)
+                If inScope.Contains(item) Then result.Add(New Task(item, depth))
+                Collect(item.Items, depth + 1, inScope, result)
             Next
         End Sub
     End Class
