@@ -1,4 +1,4 @@
-' The host's macro run: loads a macro DLL, calls QDV_Macro.Startup.EntryMethod with the arguments its
+' Stand-in for the host's macro run: loads a macro DLL, calls QDV_Macro.Startup.EntryMethod with the arguments its
 ' parameters ask for, built from an estimate file, then, unless the macro cancels, saves the estimate
 ' and prints the minute values that changed.
 Module Macro
