@@ -3,9 +3,9 @@
 Namespace SpreadsheetGear
 
     Public Interface IWorkbookWindowInfo
-        Property DisplayHorizontalScrollBar As Boolean
-        Property DisplayVerticalScrollBar As Boolean
-        Property DisplayWorkbookTabs As Boolean
+        WriteOnly Property DisplayHorizontalScrollBar As Boolean
+        WriteOnly Property DisplayVerticalScrollBar As Boolean
+        WriteOnly Property DisplayWorkbookTabs As Boolean
     End Interface
 
     Public Interface IWorksheetWindowInfo

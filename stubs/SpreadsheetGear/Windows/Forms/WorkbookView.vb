@@ -343,37 +343,23 @@ Namespace SpreadsheetGear.Windows.Forms
                 Me.View = view
             End Sub
 
-            Public Property DisplayHorizontalScrollBar As Boolean Implements IWorkbookWindowInfo.DisplayHorizontalScrollBar
-                Get
-                    Return View.Grid.ScrollBars = ScrollBars.Both OrElse View.Grid.ScrollBars = ScrollBars.Horizontal
-                End Get
+            Public WriteOnly Property DisplayHorizontalScrollBar As Boolean Implements IWorkbookWindowInfo.DisplayHorizontalScrollBar
                 Set(value As Boolean)
-                    View.Grid.ScrollBars = ScrollBarsOf(value, DisplayVerticalScrollBar)
+                    View.Grid.ScrollBars = If(value, View.Grid.ScrollBars Or ScrollBars.Horizontal, View.Grid.ScrollBars And Not ScrollBars.Horizontal)
                 End Set
             End Property
 
-            Public Property DisplayVerticalScrollBar As Boolean Implements IWorkbookWindowInfo.DisplayVerticalScrollBar
-                Get
-                    Return View.Grid.ScrollBars = ScrollBars.Both OrElse View.Grid.ScrollBars = ScrollBars.Vertical
-                End Get
+            Public WriteOnly Property DisplayVerticalScrollBar As Boolean Implements IWorkbookWindowInfo.DisplayVerticalScrollBar
                 Set(value As Boolean)
-                    View.Grid.ScrollBars = ScrollBarsOf(DisplayHorizontalScrollBar, value)
+                    View.Grid.ScrollBars = If(value, View.Grid.ScrollBars Or ScrollBars.Vertical, View.Grid.ScrollBars And Not ScrollBars.Vertical)
                 End Set
             End Property
 
-            Public Property DisplayWorkbookTabs As Boolean Implements IWorkbookWindowInfo.DisplayWorkbookTabs
-                Get
-                    Return View.SheetTabs.Visible
-                End Get
+            Public WriteOnly Property DisplayWorkbookTabs As Boolean Implements IWorkbookWindowInfo.DisplayWorkbookTabs
                 Set(value As Boolean)
                     View.SheetTabs.Visible = value
                 End Set
             End Property
-
-            Private Shared Function ScrollBarsOf(horizontal As Boolean, vertical As Boolean) As ScrollBars
-                If horizontal Then Return If(vertical, ScrollBars.Both, ScrollBars.Horizontal)
-                Return If(vertical, ScrollBars.Vertical, ScrollBars.None)
-            End Function
         End Class
     End Class
 
