@@ -95,10 +95,22 @@ Public Class DecompositionTests
         Return CType(All(Form).First(Function(c) c.Name = name), T)
     End Function
 
+    ' Raises a control's event as the user's mouse or keyboard does, through its On<event> method.
+    Private Shared Sub Raise(c As Control, method As String, e As EventArgs)
+        c.GetType().GetMethod(method, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(c, {e})
+    End Sub
+
     ' Clicks a button, check box or radio button as the user does.
     Private Sub Click(name As String)
-        Dim c = Find(Of Control)(name)
-        c.GetType().GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(c, {EventArgs.Empty})
+        Raise(Find(Of Control)(name), "OnClick", EventArgs.Empty)
+    End Sub
+
+    ' In Edition, clicks each mapping cell, then the template cell it links to ("mapping template").
+    Private Sub Link(ParamArray pairs As String())
+        For Each pair In pairs
+            View(2).ActiveWorksheet.Cells(pair.Split(" "c)(0)).Select()
+            View(1).ActiveWorksheet.Cells(pair.Split(" "c)(1)).Select()
+        Next
     End Sub
 
     Private Sub Menu(strip As ContextMenuStrip, text As String)
@@ -142,10 +154,7 @@ Public Class DecompositionTests
     ' break down, the total in H), then sorts the labour items into E and the materials into F.
     Private Sub Prepare()
         Click("chkEdit")
-        For Each pair In {"C3 $11:$11", "C5 C2", "C6 C3", "C7 C5", "C8 C6", "C13 C4", "C15 $H:$H", "C17 $A:$A", "C18 $B:$B", "C19 $D:$D", "C24 $C:$C", "C26 $E:$E", "C27 $F:$F"}
-            View(2).ActiveWorksheet.Cells(pair.Split(" "c)(0)).Select()
-            View(1).ActiveWorksheet.Cells(pair.Split(" "c)(1)).Select()
-        Next
+        Link("C3 $11:$11", "C5 C2", "C6 C3", "C7 C5", "C8 C6", "C13 C4", "C15 $H:$H", "C17 $A:$A", "C18 $B:$B", "C19 $D:$D", "C24 $C:$C", "C26 $E:$E", "C27 $F:$F")
         Type(26, 3, "")
         ' The form refills the category filter when it reads the labels, so the filter starts
         ' empty: the user picks "Non attribué" to see the items left.
@@ -250,16 +259,12 @@ Public Class DecompositionTests
         Dim links As New List(Of String), menus As String() = Nothing, marks As New List(Of String), fill = ""
         Open(Sub()
                  Click("chkEdit")
-                 Dim template = View(1).ActiveWorksheet
-                 For Each pair In {"C5 C2", "C3 $11:$11", "C17 $A:$A", "A5 C4", "C2 C4"}
-                     View(2).ActiveWorksheet.Cells(pair.Split(" "c)(0)).Select()
-                     template.Cells(pair.Split(" "c)(1)).Select()
-                 Next
+                 Link("C5 C2", "C3 $11:$11", "C17 $A:$A", "A5 C4", "C2 C4")
                  links.AddRange({"C5", "C3", "C17", "A5", "C2"}.Select(AddressOf Mapping))
                  All(View(1)).OfType(Of TabControl)().First().SelectedIndex = 0
                  links.Add(Mapping("SheetName"))
                  View(2).ActiveWorksheet.Cells("C5").Select()
-                 View(2).GetType().GetMethod("OnKeyDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(View(2), {New KeyEventArgs(Keys.Delete)})
+                 Raise(View(2), "OnKeyDown", New KeyEventArgs(Keys.Delete))
                  links.Add(Mapping("C5"))
                  Type(26, 0, "Main d'oeuvre")
                  menus = {Find(Of ListView)("ListView1").ContextMenuStrip.Items(2).Text, CStr(Find(Of Elegant.Ui.ComboBox)("ComboBox1").Items(1))}
@@ -331,13 +336,12 @@ Public Class DecompositionTests
                               For Each pair In {"btnInfo lblText", "btnApropos lblApropos"}
                                   Dim button = Find(Of Control)(pair.Split(" "c)(0))
                                   For Each hover In {"OnMouseHover", "OnMouseLeave"}
-                                      button.GetType().GetMethod(hover, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(button, {EventArgs.Empty})
+                                      Raise(button, hover, EventArgs.Empty)
                                       visible.Add(Find(Of Label)(pair.Split(" "c)(1)).Visible)
                                   Next
                               Next
                               Click("chkEdit")
-                              View(2).ActiveWorksheet.Cells("C6").Select()
-                              View(1).ActiveWorksheet.Cells("C3").Select()
+                              Link("C6 C3")
                               Click("btnClose")
                           End Sub)
         Assert.Equal({True, False, True, False}, visible)
