@@ -931,7 +931,7 @@ namespace QDV_Web_Installer
             }
 
             mysw.Close();
-            MyProcess.StartInfo.WorkingDirectory = ApplicationTempPath;
+            MyProcess.StartInfo.WorkingDirectory = ApplicationTempPath.TrimEnd('\\');
             MyProcess.StartInfo.WindowStyle = System.Diagnostics.ProcessWindowStyle.Normal;
             MyProcess.Start();
         }

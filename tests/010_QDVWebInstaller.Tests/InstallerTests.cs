@@ -82,9 +82,9 @@ namespace QDVWebInstaller.Tests
             byte[] small = Publish("Bin/small.dll", 3000), big = Publish("Data/big.bin", 2 * 512000 + 1234, 2);
             byte[] lib32 = Publish("Bin/32 bits/lib32.dll", 100, 3), lib64 = Publish("Bin/64 bits/lib64.dll", 100, 4);
             bool x64 = Environment.Is64BitProcess; // the installer runs under the same Mono
+            File.Copy(Path.Combine(Root, "stubs/CheckUpdates/bin/Debug/CheckUpdates.exe"), Path.Combine(Site, "CheckUpdates.exe"));
             StartServer();
             var installer = RunInstaller();
-            // Starting CheckUpdates.exe from a path with "\" fails under Mono, which then ends the installer.
             Assert.True(installer.WaitForExit(90000), "the installer did not end");
 
             Assert.Equal(small, File.ReadAllBytes(Path.Combine(Temp, "small.dll")));
@@ -96,6 +96,19 @@ namespace QDVWebInstaller.Tests
                 string.Join("|", inf.Where(l => !l.StartsWith("ROOT") && !l.StartsWith("INSTALL PATH"))));
             Assert.EndsWith("/Official_V4/", inf[0]);
             Assert.EndsWith(@"\Apps\QDV 7", inf.Single(l => l.StartsWith("INSTALL PATH=")));
+
+            // Last, the downloaded updater runs in the download folder with the edition's arguments and finds the settings there.
+            string log = Path.Combine(Temp, "CheckUpdates.log");
+            string[] ran = { };
+            for (int i = 0; i < 60 && ran.Length < 3; i++)
+            {
+                Thread.Sleep(500);
+                if (File.Exists(log)) ran = File.ReadAllLines(log);
+            }
+            Assert.True(ran.Length > 2, "the updater did not run in the download folder");
+            Assert.Equal("CheckUpdates started in " + Temp, ran[0]);
+            Assert.Equal("Arguments: /4 /EN /FORINSTALL", ran[1]);
+            Assert.Equal(inf.Select(l => "Settings: " + l), ran.Skip(2));
         }
 
         [Fact]
