@@ -1,4 +1,5 @@
-' The host's Gantt chart: builds its groups and rows from a file and sorts them with an add-on's comparer.
+' The host's Gantt chart: builds its groups and rows from a file and sorts them with an add-on's comparer, as a tree
+' chart does: the items at the top among themselves, and each group's items among themselves, printed depth first.
 ' File lines: key;parent key;GROUP or ROW;text;PositionOnScreen (parent key and position may be empty).
 Imports KS.Gantt
 
@@ -12,7 +13,8 @@ Module Gantt
         Dim comparerType = Assembly.LoadFrom(Path.GetFullPath(args(1))).GetType(args(3), True)
         Dim comparer = CType(Activator.CreateInstance(comparerType), IComparer(Of GanttItem))
         Dim groups As New Dictionary(Of String, GroupItem)
-        Dim items As New List(Of GanttItem)
+        ' Each parent's items by the parent's key, "" for the items at the top.
+        Dim children As New Dictionary(Of String, List(Of GanttItem))
         For Each line In File.ReadAllLines(args(2))
             If line.Trim() = "" Then Continue For
             Dim f = (line & ";;;;").Split(";"c)
@@ -26,20 +28,22 @@ Module Gantt
                 item = New GanttItem(parent, f(0).Trim(), f(3))
             End If
             If f(4).Trim() <> "" Then item.SetProperty("PositionOnScreen", f(4).Trim())
-            items.Add(item)
+            If Not children.ContainsKey(f(1).Trim()) Then children(f(1).Trim()) = New List(Of GanttItem)
+            children(f(1).Trim()).Add(item)
         Next
-        items.Sort(comparer)
-        For Each item In items
-            Dim depth = 0
-            Dim p = item.ParentItem
-            While p IsNot Nothing
-                depth += 1
-                p = p.ParentItem
-            End While
-            Dim position = item.GetProperty("PositionOnScreen")
-            Console.WriteLine(New String(" "c, depth * 2) & item.Key & "  " & item.Text & If(position Is Nothing, "", "  (" & position.ToString() & ")"))
-        Next
+        PrintSorted(children, "", comparer, 0)
         Return 0
     End Function
+
+    Private Sub PrintSorted(children As Dictionary(Of String, List(Of GanttItem)), parentKey As String, comparer As IComparer(Of GanttItem), depth As Integer)
+        Dim items As List(Of GanttItem) = Nothing
+        If Not children.TryGetValue(parentKey, items) Then Return
+        items.Sort(comparer)
+        For Each item In items
+            Dim position = item.GetProperty("PositionOnScreen")
+            Console.WriteLine(New String(" "c, depth * 2) & item.Key & "  " & item.Text & If(position Is Nothing, "", "  (" & position.ToString() & ")"))
+            If item.ItemType = GanttItemType.GROUP Then PrintSorted(children, item.Key, comparer, depth + 1)
+        Next
+    End Sub
 
 End Module

@@ -32,12 +32,37 @@ namespace CSAddOn.Tests
       return item;
     }
 
-    // Sorts the whole list as the host does and gives the keys in their new order.
-    string Sorted(IComparer<GanttItem> comparer)
+    // Sorts as the host's chart does, the items at the top among themselves and each group's items among themselves,
+    // and gives the keys depth first.
+    string Sorted(IComparer<GanttItem> comparer, GroupItem parent = null)
     {
-      items.Sort(comparer);
-      return string.Join(" ", items.Select(i => i.Key));
+      var level = items.Where(i => i.ParentItem == parent).ToList();
+      level.Sort(comparer);
+      return string.Join(" ", level.Select(i => i is GroupItem g ? (i.Key + " " + Sorted(comparer, g)).Trim() : i.Key));
     }
+
+    // Groups two deep, 30 items added in tree order and shuffled: T1..T3, each with the sub-groups S1 ("Upper") and
+    // S2 ("Lower") of three rows, then a row X ("Scaffold"). The top groups' texts run against their keys.
+    void DeepChart()
+    {
+      items.Clear();
+      string[] texts = { "Walls", "Roof", "Foundations" };
+      for (int t = 1; t <= 3; t++)
+      {
+        var top = new GroupItem(null, "T" + t, texts[t - 1]);
+        items.Insert(items.Count / 2, top);
+        foreach (var sub in new[] { new GroupItem(top, top.Key + "S1", "Upper"), new GroupItem(top, top.Key + "S2", "Lower") })
+        {
+          items.Insert(items.Count / 2, sub);
+          for (int r = 1; r <= 3; r++) items.Insert(items.Count / 2, new GanttItem(sub, sub.Key + "R" + r, "Row " + (4 - r)));
+        }
+        items.Insert(items.Count / 2, new GanttItem(top, top.Key + "X", "Scaffold"));
+      }
+    }
+
+    // The keys of the top group Tt depth first, its children in the order given, each sub-group with its rows R1..R3.
+    static string Branch(int t, params string[] children) =>
+      "T" + t + " " + string.Join(" ", children.Select(c => c == "X" ? "T" + t + c : string.Join(" ", new[] { "", "R1", "R2", "R3" }.Select(r => "T" + t + c + r))));
 
     [Fact]
     public void TreeOrderPutsEachGroupBeforeItsItemsAndKeepsSiblingsInPlace()
@@ -49,6 +74,20 @@ namespace CSAddOn.Tests
     public void AlphabeticGroupsSortGroupsByTextButKeepRowsInPlace()
     {
       Assert.Equal("F F1 F2 R W W1 W11 W12", Sorted(new MyGanttItemComparerByAlphabeticGroups()));
+    }
+
+    [Fact]
+    public void TreeOrderComesBackForGroupsTwoDeep()
+    {
+      DeepChart();
+      Assert.Equal(string.Join(" ", new[] { 1, 2, 3 }.Select(t => Branch(t, "S1", "S2", "X"))), Sorted(new MyGanttItemComparer()));
+    }
+
+    [Fact]
+    public void AlphabeticGroupsOrderEachParentsItemsForGroupsTwoDeep()
+    {
+      DeepChart();
+      Assert.Equal(string.Join(" ", new[] { 3, 2, 1 }.Select(t => Branch(t, "S2", "X", "S1"))), Sorted(new MyGanttItemComparerByAlphabeticGroups()));
     }
 
     [Fact]
