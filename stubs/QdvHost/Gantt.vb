@@ -18,7 +18,8 @@ Module Gantt
         For Each line In File.ReadAllLines(args(2))
             If line.Trim() = "" Then Continue For
             Dim f = (line & ";;;;").Split(";"c)
-            Dim parent = If(f(1).Trim() = "", Nothing, groups(f(1).Trim()))
+            Dim parentKey = f(1).Trim()
+            Dim parent = If(parentKey = "", Nothing, groups(parentKey))
             Dim item As GanttItem
             If f(2).Trim().ToUpper() = "GROUP" Then
                 Dim group As New GroupItem(parent, f(0).Trim(), f(3))
@@ -28,8 +29,8 @@ Module Gantt
                 item = New GanttItem(parent, f(0).Trim(), f(3))
             End If
             If f(4).Trim() <> "" Then item.SetProperty("PositionOnScreen", f(4).Trim())
-            If Not children.ContainsKey(f(1).Trim()) Then children(f(1).Trim()) = New List(Of GanttItem)
-            children(f(1).Trim()).Add(item)
+            If Not children.ContainsKey(parentKey) Then children(parentKey) = New List(Of GanttItem)
+            children(parentKey).Add(item)
         Next
         PrintSorted(children, "", comparer, 0)
         Return 0
