@@ -126,8 +126,11 @@ Public Class Macro2ExtendedFunction
 
         ' Elements missing from the file keep the defaults set in MacroInfo, which are empty
         ' strings, False and Nothing.
-        Info = Serializer.Deserialize(Reader)
-        Reader.Close()
+        Try
+            Info = Serializer.Deserialize(Reader)
+        Finally
+            Reader.Close()
+        End Try
 
         TextBoxMacroSource.Text = Info.MacroSource
         TextBoxComment.Text = Info.Comment
@@ -205,6 +208,7 @@ Public Class Macro2ExtendedFunction
                     ' previous image stays in place.
                     If MyImage.Width <> 16 Or MyImage.Height <> 16 Then
                         MsgBox("Small images must have a size of 16 x 16 pixels!", MsgBoxStyle.Exclamation)
+                        MyImage.Dispose()
                         Exit Sub
                     End If
                     PictureBoxSmallImage.Image = MyImage
@@ -216,6 +220,7 @@ Public Class Macro2ExtendedFunction
                     ' previous image stays in place.
                     If MyImage.Width <> 32 Or MyImage.Height <> 32 Then
                         MsgBox("Large images must have a size of 32 x 32 pixels!", MsgBoxStyle.Exclamation)
+                        MyImage.Dispose()
                         Exit Sub
                     End If
                     PictureBoxLargeImage.Image = MyImage
@@ -371,12 +376,13 @@ Public Class Macro2ExtendedFunction
             Exit Sub
         End If
 
+        Dim ProjectFile As String = ""
+        Dim FuncTempFile As String = ""
         Try
             ' This path adds an extension to a fresh temporary name, for example
             ' "C:\Temp\tmp1A2.tmp" becomes "C:\Temp\tmp1A2.tmp.xml". Only the folder part is used
             ' for the fixed data file name below.
-            Dim ProjectFile As String = System.IO.Path.GetTempFileName() & ".xml"
-            Dim FuncTempFile As String
+            ProjectFile = System.IO.Path.GetTempFileName() & ".xml"
             SaveProject(ProjectFile)
 
             If System.IO.File.Exists(System.IO.Path.GetDirectoryName(ProjectFile) & "\ExtendedFunctionData.xml") Then
@@ -394,9 +400,10 @@ Public Class Macro2ExtendedFunction
             ' macro unchanged.
             System.IO.File.Copy(Me.TextBoxMacroSource.Text.Trim(), FuncTempFile)
 
-            ' A failed append only shows a message. The copy to the target file below still runs.
+            ' A failed append leaves the target file as it is.
             If AppendFileToArchive(System.IO.Path.GetDirectoryName(ProjectFile) & "\ExtendedFunctionData.xml", FuncTempFile) <> -1 Then
                 MsgBox("Cannot append to archive!", MsgBoxStyle.Exclamation)
+                Exit Sub
             End If
 
             ' File.Copy without the overwrite flag throws if the target exists, so an existing
@@ -411,14 +418,22 @@ Public Class Macro2ExtendedFunction
             ' and is what SaveProject writes as TargetFile.
             _FunctionFile = SaveDialog1.FileName
 
-
-            System.IO.File.Delete(System.IO.Path.GetDirectoryName(ProjectFile) & "\ExtendedFunctionData.xml")
-            System.IO.File.Delete(FuncTempFile)
-
             MsgBox("IXDAZA Extended Function was created successfully!", MsgBoxStyle.Information)
 
         Catch ex As Exception
             MsgBox("Cannot save project!" & Chr(13) & Chr(10) & Chr(13) & Chr(10) & ex.Message, MsgBoxStyle.Exclamation)
+        Finally
+            ' The temporary files go on every path, with the empty files that GetTempFileName made
+            ' for the names the extensions were added to.
+            If ProjectFile <> "" Then
+                System.IO.File.Delete(ProjectFile)
+                System.IO.File.Delete(System.IO.Path.GetDirectoryName(ProjectFile) & "\ExtendedFunctionData.xml")
+                System.IO.File.Delete(System.IO.Path.ChangeExtension(ProjectFile, Nothing))
+            End If
+            If FuncTempFile <> "" Then
+                System.IO.File.Delete(FuncTempFile)
+                System.IO.File.Delete(System.IO.Path.ChangeExtension(FuncTempFile, Nothing))
+            End If
         End Try
     End Sub
 
@@ -455,6 +470,7 @@ Public Class Macro2ExtendedFunction
         ' stores it in an Integer. So -1 means success here and in the checks below.
         success = zip.OpenZip(ArchiveName)
         If (success <> -1) Then
+            zip.Dispose()
             Return success
         End If
 
@@ -463,6 +479,7 @@ Public Class Macro2ExtendedFunction
         Dim bSuppressSubDirReferences As Boolean = False
         success = zip.AppendOneFileOrDir(FileToAppend, bSuppressSubDirReferences)
         If (success <> -1) Then
+            zip.Dispose()
             Return success
         End If
 
@@ -470,6 +487,7 @@ Public Class Macro2ExtendedFunction
         ' This writes the archive back to its own path, so the data file ends up inside the
         ' temporary function file.
         success = zip.WriteZipAndClose()
+        zip.Dispose()
 
         Return success
     End Function
