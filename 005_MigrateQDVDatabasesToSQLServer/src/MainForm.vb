@@ -92,15 +92,16 @@ Public Class MainForm
 
     Private Function selectDatabase(ByRef newDb As Boolean) As QDAPI.QDVDatabaseInfo
         Dim allowedDatabaseTypes As frmSelectDatabase.EAllowedDatabaseTypes = 0
-        Dim f As New frmSelectDatabase(GetQDVApi(), allowedDatabaseTypes, False, True, _waitBar, Nothing)
-        f.SelectPathMode = True
+        Using f As New frmSelectDatabase(GetQDVApi(), allowedDatabaseTypes, False, True, _waitBar, Nothing)
+            f.SelectPathMode = True
 
-        If f.ShowDialog = DialogResult.OK Then
-            newDb = f.JustAddedDatabases.Contains(f.SelectedDatabase)
-            Return f.SelectedDatabaseInfo
-        Else
-            Return Nothing
-        End If
+            If f.ShowDialog = DialogResult.OK Then
+                newDb = f.JustAddedDatabases.Contains(f.SelectedDatabase)
+                Return f.SelectedDatabaseInfo
+            Else
+                Return Nothing
+            End If
+        End Using
     End Function
 
     Private Sub btnOpenSourceDir_Click(sender As Object, e As EventArgs) Handles btnOpenSourceDir.Click

@@ -286,16 +286,16 @@ Public Class MigrateQDVDatabases
         _waitBar.StartProcess("Get Manufacturer Tree IDs", 100, True, False, 5000)
         Dim tids As New Dictionary(Of String, Integer)
         Try
-            Using conMgrT
-                conMgrT.OpenConnection()
-                Using dr = conMgrT.GetDataReader("select name, TreeID from QDVPublishedDatabases")
-                    While dr.Read
-                        ' Names are upper-cased for lookups that ignore case; two names differing
-                        ' only in case make Add throw.
-                        tids.Add(dr.GetString(0).ToUpper, dr.GetInt32(1))
-                    End While
-                    Return tids
-                End Using
+            ' The target's connection manager is shared with the import that follows, so it stays
+            ' open.
+            conMgrT.OpenConnection()
+            Using dr = conMgrT.GetDataReader("select name, TreeID from QDVPublishedDatabases")
+                While dr.Read
+                    ' Names are upper-cased for lookups that ignore case; two names differing
+                    ' only in case make Add throw.
+                    tids.Add(dr.GetString(0).ToUpper, dr.GetInt32(1))
+                End While
+                Return tids
             End Using
         Finally
             _waitBar.StopProcess()
@@ -345,10 +345,12 @@ Public Class MigrateQDVDatabases
                     Try
                         ' A file whose view name cannot be read is logged and left out; the other
                         ' files are still published.
-                        Dim viewName As String = GetDatabaseViewName(Common.GetConnectionManager(f.FullName, ""), tableName, viewsOn.ToString)
-                        If (viewName IsNot Nothing) Then
-                            viewNames.Add(viewName)
-                        End If
+                        Using conMgrS = Common.GetConnectionManager(f.FullName, "")
+                            Dim viewName As String = GetDatabaseViewName(conMgrS, tableName, viewsOn.ToString)
+                            If (viewName IsNot Nothing) Then
+                                viewNames.Add(viewName)
+                            End If
+                        End Using
                     Catch ex As Exception
                         LogAction.Invoke($"ERROR: Get {viewsOn.ToString} from {f.Name} failed.")
                     End Try

@@ -1,8 +1,8 @@
 ' Stand-in for the host's data layer (LorsaTro.Data.ConnectionManager): one connection to a catalogue
 ' database, a local catalogue file (SQLite, through Mono's Mono.Data.Sqlite) or a server database
 ' (MariaDB, through MySqlConnector, addressed as mariadb://user:password@host:port/database). Every
-' method opens the connection on demand and runs inside the current transaction; Dispose only closes
-' the connection, so the manager can be opened again.
+' method opens the connection on demand and runs inside the current transaction; Dispose releases the
+' connection, after which the manager can't be used.
 Imports System.Data.Common
 Imports Mono.Data.Sqlite
 Imports MySqlConnector
@@ -117,7 +117,7 @@ Namespace LorsaTro.Data
         End Function
 
         Public Sub Dispose() Implements IDisposable.Dispose
-            _connection.Close()
+            _connection.Dispose()
         End Sub
 
     End Class
