@@ -7,10 +7,10 @@ namespace CSAddOn
   public class ConversionFunctions
   {
     /// <summary>
-    /// Read once when the object is created, from the current UI culture, and used for every later
-    /// conversion.
+    /// Read once when the object is created, from the current culture that Convert.ToDouble reads
+    /// with, and used for every later conversion.
     /// </summary>
-    string DecimalSeparator = CultureInfo.CurrentUICulture.NumberFormat.NumberDecimalSeparator;
+    string DecimalSeparator = CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator;
     public double USStringToDouble(string Data)
     {
       string StringToConvert;

@@ -32,14 +32,16 @@ namespace CSAddOn
         {
           nGanttItem2 = Conversion.USStringToDouble(strValue);
         }
-        // Positions are ordered only when both are above zero; any other case returns -1, and so
-        // do equal positions on distinct items.
+        // Positions above zero are ordered by value, and equal ones compare equal; an item without
+        // such a position comes before the items with one.
+        if (item1 == item2) return 0;
         if (nGanttItem1 > 0 & nGanttItem2 > 0)
         {
-          if (item1 == item2) return 0;
           if (nGanttItem1 > nGanttItem2) return 1;
-          else return -1;
+          else if (nGanttItem1 < nGanttItem2) return -1;
+          else return 0;
         }
+        return (nGanttItem1 > 0).CompareTo(nGanttItem2 > 0);
       }
       return -1;
     }

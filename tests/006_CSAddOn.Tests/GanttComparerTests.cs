@@ -106,13 +106,21 @@ namespace CSAddOn.Tests
       Assert.Equal("W W1 W12 W11 F F2 F1 R", Sorted(new MyGanttItemComparerAsWBS()));
     }
 
+    // An item without a position comes first, either way round; an item and a twin at the same place compare equal.
     [Fact]
-    public void WbsAnswersMinusOneBothWaysForAnItemWithoutPosition()
+    public void WbsPutsAnItemWithoutPositionFirstAndComparesEqualPositionsEqual()
     {
       var comparer = new MyGanttItemComparerAsWBS();
       var none = new GanttItem(null, "N", "No position");
-      Assert.Equal(-1, comparer.Compare(none, items[0]));
-      Assert.Equal(-1, comparer.Compare(items[0], none));
+      var walls = items.Single(i => i.Key == "W");
+      var twin = new GanttItem(null, "T", "Same place");
+      twin.SetProperty("PositionOnScreen", "1,0");
+      Assert.Equal(-1, comparer.Compare(none, walls));
+      Assert.Equal(1, comparer.Compare(walls, none));
+      Assert.Equal(0, comparer.Compare(none, none));
+      Assert.Equal(0, comparer.Compare(walls, twin));
+      items.Add(none);
+      Assert.Equal("N W W1 W12 W11 F F2 F1 R", Sorted(comparer));
     }
 
     [Fact]
@@ -127,6 +135,9 @@ namespace CSAddOn.Tests
         Assert.Equal(1.5, conversion.USStringToDouble("1.5"));
         Assert.Equal(1.5, conversion.USStringToDouble("1,5"));
         Assert.Equal("1.5", conversion.AlwaysADot("1,5"));
+        // The separator follows the culture that numbers are read with, not the language of the screens.
+        Thread.CurrentThread.CurrentUICulture = new CultureInfo("en-US");
+        Assert.Equal(1.5, new ConversionFunctions().USStringToDouble("1.5"));
       }
       finally
       {
