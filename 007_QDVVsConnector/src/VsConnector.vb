@@ -165,6 +165,7 @@ Public Class VsConnector
                                 Process.Start(vsixPath)
                             Catch ex As Exception
                             End Try
+                            Return
                         End If
                     End If
                 End If
@@ -178,6 +179,7 @@ Public Class VsConnector
         Catch ex As VisualStudioNotFoundException
             Throw ex
         Catch ex As Exception
+            Common.MsgBox(ex.Message, MsgBoxStyle.Critical, "", CType(0, MsgBoxResult))
             Return
         Finally
             ' An instance that is not left open is closed and dropped, so the next open starts
@@ -319,8 +321,9 @@ Public Class VsConnector
             End If
         Catch exception As Exception
             args = New AsyncCompletedEventArgs(exception, False, Nothing)
+            MessageBox.Show(exception.Message, "", MessageBoxButtons.OK, MessageBoxIcon.Hand)
         End Try
-        ' Raised after success, a missing assembly or an exception alike.
+        ' Raised after success, a missing assembly or an exception alike, once any message is closed.
         RaiseEvent RunCompiledMacroCompleted()
     End Sub
 
@@ -373,8 +376,9 @@ Public Class VsConnector
                 Common.MsgBox(String.Format(Resources.ProjectCouldntBeFound, projectFile), MsgBoxStyle.Exclamation, "", CType(0, MsgBoxResult))
             End If
         Catch ex As Exception
+            Common.MsgBox(ex.Message, MsgBoxStyle.Critical, "", CType(0, MsgBoxResult))
         End Try
-        ' Raised in every case, including a cancelled save and swallowed errors.
+        ' Raised in every case, including a cancelled save and a failure, once its message is closed.
         RaiseEvent SaveMacroFromVisualStudioCompleted()
     End Sub
 
@@ -408,6 +412,7 @@ Public Class VsConnector
                 Common.MsgBox(String.Format(Resources.ProjectCouldntBeFound, projectFile), MsgBoxStyle.Exclamation, "", CType(0, MsgBoxResult))
             End If
         Catch ex As Exception
+            Common.MsgBox(ex.Message, MsgBoxStyle.Critical, "", CType(0, MsgBoxResult))
         End Try
         RaiseEvent SaveMacroFromVisualStudioCompleted()
     End Sub

@@ -15,10 +15,9 @@ Friend MustInherit Class VsExtensionsInfo
     End Sub
 
     Public Shared Function GetExtensionsInfo(ByVal devenv As DevenvInstance) As VsExtensionsInfo
-        ' The DTE version string is compared as text with "15."; lower values get
-        ' VsExtensionsInfo1, all others VsExtensionsInfo2, whose constructor repeats the same
-        ' test.
-        If devenv.Dte.Version < "15." Then
+        ' The DTE version is compared as a version with 15.0; lower values get VsExtensionsInfo1,
+        ' all others VsExtensionsInfo2, whose constructor repeats the same test.
+        If Version.Parse(devenv.Dte.Version) < New Version(15, 0) Then
             Return New VsExtensionsInfo1(devenv)
         Else
             Return New VsExtensionsInfo2(devenv)
@@ -53,15 +52,16 @@ Friend MustInherit Class VsExtensionsInfo
     Public Overridable Function IsQdvVsixEnabled() As Boolean
         Try
             Dim EnabledExtensionsPath = "ExtensionManager\EnabledExtensions"
-            Dim EnabledExtensionsKey = RootRegistryKey.OpenSubKey(EnabledExtensionsPath, False)
-            If EnabledExtensionsKey IsNot Nothing Then
-                Dim names = EnabledExtensionsKey.GetValueNames
-                For Each name In names
-                    If name.ToLower.Contains(QdvVsixId.ToLower) Then
-                        Return True
-                    End If
-                Next
-            End If
+            Using EnabledExtensionsKey = RootRegistryKey.OpenSubKey(EnabledExtensionsPath, False)
+                If EnabledExtensionsKey IsNot Nothing Then
+                    Dim names = EnabledExtensionsKey.GetValueNames
+                    For Each name In names
+                        If name.ToLower.Contains(QdvVsixId.ToLower) Then
+                            Return True
+                        End If
+                    Next
+                End If
+            End Using
             Return False
 
         Catch ex As Exception
@@ -126,18 +126,19 @@ Friend MustInherit Class VsExtensionsInfo
     Private Function IsExtensionInPendingDeletions(ByVal vsixId As String, ByVal vsixInstallFolder As String) As Boolean
         Try
             Dim PendingDeletionsPath = "ExtensionManager\PendingDeletions"
-            Dim PendingDeletionsKey = RootRegistryKey.OpenSubKey(PendingDeletionsPath, False)
-            If PendingDeletionsKey IsNot Nothing Then
-                Dim names = PendingDeletionsKey.GetValueNames
-                For Each name In names
-                    If name.ToLower.Contains(vsixId.ToLower) Then
-                        Dim pendingDeletionValue = PendingDeletionsKey.GetValue(name).ToString()
-                        If pendingDeletionValue.ToLower.Contains(vsixInstallFolder.ToLower) Then
-                            Return True
+            Using PendingDeletionsKey = RootRegistryKey.OpenSubKey(PendingDeletionsPath, False)
+                If PendingDeletionsKey IsNot Nothing Then
+                    Dim names = PendingDeletionsKey.GetValueNames
+                    For Each name In names
+                        If name.ToLower.Contains(vsixId.ToLower) Then
+                            Dim pendingDeletionValue = PendingDeletionsKey.GetValue(name).ToString()
+                            If pendingDeletionValue.ToLower.Contains(vsixInstallFolder.ToLower) Then
+                                Return True
+                            End If
                         End If
-                    End If
-                Next
-            End If
+                    Next
+                End If
+            End Using
             Return False
 
         Catch ex As Exception

@@ -67,10 +67,11 @@ Class VsExtensionsInfo2
                 ' read access. The settings sit under the RegistryRoot path inside it, hence the
                 ' second OpenSubKey.
                 Dim privateRegFilePath As String = System.IO.Path.Combine(AppDataLocalFolder, "privateregistry.bin")
-                _RootRegistryKey = RegistryNativeMethods.RegLoadAppKey(privateRegFilePath)
-                ' If that path is absent the cached key is Nothing, and the callers' Try blocks
-                ' then answer False.
-                _RootRegistryKey = _RootRegistryKey.OpenSubKey(Dte.RegistryRoot, False)
+                Using hiveKey = RegistryNativeMethods.RegLoadAppKey(privateRegFilePath)
+                    ' If that path is absent the cached key is Nothing, and the callers' Try blocks
+                    ' then answer False.
+                    _RootRegistryKey = hiveKey.OpenSubKey(Dte.RegistryRoot, False)
+                End Using
 
             End If
             Return _RootRegistryKey
@@ -86,7 +87,7 @@ Class VsExtensionsInfo2
 
     Public Sub New(ByVal devenv As DevenvInstance)
         MyBase.New(devenv)
-        If devenv.Dte.Version < "15." Then
+        If Version.Parse(devenv.Dte.Version) < New Version(15, 0) Then
             Throw New ArgumentException("Cannot create instance for DTE with version less than 15.0.")
         End If
     End Sub

@@ -23,9 +23,8 @@ Public Class VsSetupConfiguration
 
 
     ''' <summary>
-    ''' The order is 2010, 2012, 2013, 2015, then 2017 and later in enumeration order, and
-    ''' GetHighestInstalledVsInstance depends on it. An exception stops the scan and returns what
-    ''' was collected.
+    ''' The order is 2010, 2012, 2013, 2015, then 2017 and later in enumeration order. An exception
+    ''' stops the scan and returns what was collected.
     ''' </summary>
     Public Shared Function GetInstalledVsInstances() As Generic.IList(Of VsSetupInstance)
 
@@ -76,9 +75,9 @@ Public Class VsSetupConfiguration
     End Function
 
     Friend Shared Function GetHighestInstalledVsInstance() As VsSetupInstance
-        ' This is the last list entry, so "highest" follows the order above, not a version
-        ' comparison. With no installations it returns Nothing.
-        Return GetInstalledVsInstances().LastOrDefault
+        ' The instance with the highest version; of equal versions, the last one listed. With no
+        ' installations it returns Nothing.
+        Return GetInstalledVsInstances().OrderBy(Function(i) Version.Parse(i.Version)).LastOrDefault
     End Function
 
     Private Shared Function GetInstalledVs2017Instances() As IList(Of VsSetupInstance)

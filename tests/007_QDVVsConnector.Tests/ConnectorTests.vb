@@ -134,6 +134,20 @@ Public Class ConnectorTests
         Assert.Equal(2, Completed)
     End Sub
 
+    ' A project naming a file that isn't there can't be saved: the failure is shown each time, the
+    ' stored macro stays, and the save still ends.
+    <Fact>
+    Public Sub ASaveThatFailsIsShownAndKeepsTheStoredMacro()
+        EditSource("<Compile Include=""Startup.vb"" />", "<Compile Include=""Startup.vb"" /><Compile Include=""Helper.vb"" />", "ListRows/ListRows.vbproj")
+        Dim before = StoredSource()
+        Run(Sub() Connector.SaveMacroFromVisualStudio(Project))
+        Run(Sub() Connector.SaveAndCompileMacroFromVisualStudio(Project))
+        Assert.Equal(2, Shown.Count)
+        Assert.All(Shown, Sub(text) Assert.Contains("Helper.vb", text))
+        Assert.Equal(before, StoredSource())
+        Assert.Equal(2, Completed)
+    End Sub
+
     ' Without a programming licence: the warning each time, the licence message from the fourth
     ' compilation on, and the save goes ahead.
     <Fact>
