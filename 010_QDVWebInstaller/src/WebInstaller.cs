@@ -210,11 +210,15 @@ namespace QDV_Web_Installer
                             }
                             else
                             {
+                                // The list page itself: it is asked for again.
                                 if (!Information.IsNothing(webcontrol))
                                 {
                                     webcontrol.Dispose();
                                 }
-                                CloseApp();
+                                webcontrol = new WebBrowser();
+                                DownloadDocument(RootAddress, "updateWebInstaller.htm");
+                                ProjectData.ClearProjectError();
+                                return;
                             }
                         }
                         Interaction.MsgBox(QDV_Web_Installer.My.Resources.Resources.ConnectionTimeOut, MsgBoxStyle.Critical, null);
@@ -1058,7 +1062,7 @@ namespace QDV_Web_Installer
             }
 
             var strm = new FileStream(destFile, global::System.IO.FileMode.Create);
-            strm.Write(bytec, 0, global::Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(bytec.Length - 1));
+            strm.Write(bytec, 0, global::Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(bytec.Length));
             strm.Close();
         }
 

@@ -2,7 +2,7 @@
 // At start it publishes every file under <folder>; on 127.0.0.1:<port> it serves, under Official_V4/ and Beta_V4/,
 // the list page updateWebInstaller.htm (one line a file: id|path|SHA-1|chunks|size|SHA-1, the path with "\",
 // chunks 0 for a file of one page) and the file pages <id>.htm or, for a file over 512000 bytes, <id>_<n>.htm.
-// A file page holds the bytes in base64 with one pad byte added, which the installer drops.
+// A file page holds the bytes in base64.
 // Each request is logged on standard output.
 using System;
 using System.IO;
@@ -69,10 +69,8 @@ namespace UpdateServer
             if (chunked != (chunk > 0) || (long)(chunk - 1) * ChunkSize >= data.Length) return null;
             int start = chunked ? (chunk - 1) * ChunkSize : 0;
             int length = chunked ? Math.Min(ChunkSize, data.Length - start) : data.Length;
-            byte[] padded = new byte[length + 1];
-            Array.Copy(data, start, padded, 0, length);
             string title = "Update_QDV7_File:" + path + (chunked ? "_" + chunk : "");
-            return "<html><head><title>" + WebUtility.HtmlEncode(title) + "</title></head><body>\r\n<p>" + Convert.ToBase64String(padded) + Tail;
+            return "<html><head><title>" + WebUtility.HtmlEncode(title) + "</title></head><body>\r\n<p>" + Convert.ToBase64String(data, start, length) + Tail;
         }
     }
 }
