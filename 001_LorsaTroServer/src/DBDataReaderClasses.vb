@@ -220,8 +220,9 @@ Public Class DBDataReaderService
         If dict.Count = 0 Then
             Return Nothing
         Else
-            ' The type comes from the first row's value, not from the current row.
-            Return dict(0).Values(ordinal).GetType
+            ' The type comes from the first row's value, not from the current row; a null there
+            ' gives Object.
+            Return If(dict(0).Values(ordinal)?.GetType, GetType(Object))
         End If
 
     End Function
@@ -256,15 +257,16 @@ Public Class DBDataReaderService
         If dict.Count = 0 Then
             Return 0
         Else
-            ' This fills exactly values.Count slots from the current row in key order. An
-            ' array longer than the row makes ElementAt throw ArgumentOutOfRangeException.
+            ' This fills the slots that both the array and the current row have, in key order,
+            ' and returns how many.
             Dim cols = dict(index).Values.ToList
+            Dim count = Math.Min(values.Count, cols.Count)
 
-            For i = 0 To values.Count - 1
+            For i = 0 To count - 1
                 values(i) = cols.ElementAt(i)
             Next
 
-            Return 1
+            Return count
         End If
     End Function
 
@@ -296,7 +298,9 @@ Public Class DBDataReaderService
         If dict.Count = 0 Then
             Return False
         ElseIf index < dict.Count Then
-            Return True
+            ' The rows are one result set: the rows left are passed over, and there is no next set.
+            index = dict.Count
+            Return False
         Else
             Return False
         End If

@@ -137,6 +137,7 @@ Public Class DbParameterCollectionService
     Public Overrides Function Add(value As Object) As Integer
         ' A value that is not a DbParameter throws InvalidCastException here.
         Me.parametersList.Add(CType(value, DbParameter))
+        Return Me.parametersList.Count - 1
     End Function
 
     Public Overrides Sub AddRange(values As Array)
@@ -152,9 +153,8 @@ Public Class DbParameterCollectionService
     End Function
 
     Public Overrides Function Contains(value As String) As Boolean
-        ' This matches each parameter's Value as text, not its name. Parameters whose Value is
-        ' null never match.
-        Return Not Me.parametersList.FirstOrDefault(Function(p) p.Value IsNot Nothing AndAlso p.Value.ToString = value) Is Nothing
+        ' This matches the parameter names, as GetParameter does.
+        Return Not Me.parametersList.FirstOrDefault(Function(p) p.ParameterName IsNot Nothing AndAlso p.ParameterName = value) Is Nothing
     End Function
 
     Public Overrides Sub CopyTo(array As Array, index As Integer)
@@ -181,9 +181,8 @@ Public Class DbParameterCollectionService
     End Function
 
     Public Overrides Function IndexOf(value As Object) As Integer
-        ' This compares each parameter's Value with the argument rather than the parameter
-        ' object, and skips null values.
-        Dim result As DbParameter = Me.parametersList.FirstOrDefault(Function(p) p.Value IsNot Nothing AndAlso p.Value = value)
+        ' This looks for the parameter object itself.
+        Dim result As DbParameter = Me.parametersList.FirstOrDefault(Function(p) p Is value)
 
         ' -1 signals no match, as IList.IndexOf does.
         Return If(result IsNot Nothing, Me.parametersList.IndexOf(result), -1)

@@ -11,10 +11,11 @@ Public Class DbProviderFactoryService
     Public Shared Instance As New DbProviderFactoryService
 
     Dim client As HttpClient = Nothing
+    Dim clientLock As New Object
 
     Public Overrides ReadOnly Property CanCreateDataSourceEnumerator As Boolean
         Get
-            Return True
+            Return False
         End Get
     End Property
 
@@ -23,10 +24,12 @@ Public Class DbProviderFactoryService
         Dim conn = New DbConnectionService
 
         ' The client is created on the first CreateConnection and then reused for every later
-        ' connection.
-        If client Is Nothing Then
-            client = New HttpClient
-        End If
+        ' connection; the lock keeps two first calls at once from making two.
+        SyncLock clientLock
+            If client Is Nothing Then
+                client = New HttpClient
+            End If
+        End SyncLock
         ' This hands over a reference, so all connections share one HttpClient instance.
         conn.client = client
 

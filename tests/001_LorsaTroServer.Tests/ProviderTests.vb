@@ -59,6 +59,9 @@ Public Class ProviderTests
                 Assert.Equal(0.25, reader.GetDouble(3))
                 Assert.Equal("bolts", reader("name"))
                 Assert.Equal("bolts", reader(1))
+                Dim values(5) As Object
+                Assert.Equal(4, reader.GetValues(values))
+                Assert.Equal({1L, "bolts", 40L, 0.25, Nothing, Nothing}, values)
                 Assert.True(reader.Read())
                 Assert.Equal("nuts", reader(1))
                 Assert.False(reader.Read())
@@ -106,6 +109,14 @@ Public Class ProviderTests
                 Assert.All(Enumerable.Range(0, 4), Sub(i) Assert.Null(reader.GetValue(i)))
             End Using
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub ParametersAreFoundByNameAndByObject()
+        Dim parameters = Command(DbProviderFactoryService.Instance.CreateConnection(), "SELECT @p0 + @p1", 2, 3).Parameters
+        Assert.True(parameters.Contains("@p1"))
+        Assert.False(parameters.Contains("3"))
+        Assert.Equal(1, parameters.IndexOf(parameters(1)))
     End Sub
 
     <Fact>
