@@ -71,6 +71,8 @@ namespace QDV7_Updater_NonAdmin
 							}
 							sr.Close();
 						} catch (Exception ex) {
+							Interaction.MsgBox("Cannot read: " + Application.StartupPath + "\\WebDownloaderSettings.inf" + Constants.vbNewLine + Constants.vbNewLine + ex.Message, MsgBoxStyle.Critical, "Installation Aborted!");
+							Environment.Exit(0);
 						}
 						
 						if (strQDVDir != "") {
@@ -195,7 +197,7 @@ namespace QDV7_Updater_NonAdmin
                                 try
                                 {
                                     StreamReader ask = new StreamReader(Application.StartupPath + "\\MustSwitchServerAddress.inf");
-                                    mustSwitchServerAddress = ask.ReadLine();
+                                    mustSwitchServerAddress = ask.ReadLine() ?? "";
                                     ask.Close();
                                 }
                                 catch (Exception ex)
