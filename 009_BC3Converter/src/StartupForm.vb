@@ -88,7 +88,7 @@ Public Class StartupForm
                 Dim tmpPrice As String = Split(tmp(4), "\")(0)
                 tmpArticle.Price = ConvertToDouble(tmpPrice)
                 Dim tmpDate As String = Split(tmp(5), "\")(0)
-                tmpArticle.TypeOfArticle = tmp(5).Trim
+                tmpArticle.TypeOfArticle = tmp(6).Trim
                 DictionaryOfArticles.Add(tmpCode, tmpArticle)
             End If
         Next i
