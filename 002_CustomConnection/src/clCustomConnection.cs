@@ -103,7 +103,7 @@ namespace Custom_Connection
 				string login = "YOUR_SERVICE_LOGIN";
 				string pass = "YOUR_SERVICE_PASSWORD";
 
-				WebClient webClient = new WebClient();
+				using WebClient webClient = new WebClient();
 
 				webClient.Headers["Content-type"] = "application/json";
 				webClient.Credentials = new NetworkCredential(login, pass);
