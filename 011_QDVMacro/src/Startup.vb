@@ -60,8 +60,9 @@ Public Class Startup
             ' version is set after the constructor, so the constructor still sees it empty.
             formsourcesui.version = version
             formsourcesui.ShowDialog()
-
+            formsourcesui.Dispose()
         End If
+        Fichier.Dispose()
 
     End Sub
 

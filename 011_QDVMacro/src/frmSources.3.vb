@@ -58,7 +58,8 @@ Partial Public Class frmSources
             ' EXCEL
 
             If Format = 3 Then
-                Texte = String.Format(Texte, "#,## €")
+                Dim valeur = Val(Texte)
+                Texte = String.Format("{0:#,## €}", valeur)
             End If
 
             If Format = 4 Then
@@ -88,7 +89,7 @@ Partial Public Class frmSources
     ''' <summary>
     ''' Expects an absolute reference such as "$B$7", which splits on "$" into "", "B" and "7".
     ''' Empty input passes unchanged. Input not starting with "$" is cleared through the ByRef
-    ''' argument and fails.
+    ''' argument and fails; input with a single "$", such as "$B7", fails.
     ''' </summary>
     Public Function CellIsCorrect(ByRef Cell As String) As Boolean
         If Cell = "" Then
@@ -108,7 +109,7 @@ Partial Public Class frmSources
 
         ' Only the first character of the column and row parts is tested. Colons are trimmed
         ' first, so a range part like "B:" still counts as a letter.
-        If Char.IsLetter(ListInfo(1).ToString().Trim(":")) And Char.IsNumber(ListInfo(2).ToString()) Then
+        If ListInfo.Length > 2 AndAlso Char.IsLetter(ListInfo(1).ToString().Trim(":")) AndAlso Char.IsNumber(ListInfo(2).ToString()) Then
             Cell = Cell
             CellIsCorrect = True
         End If
@@ -158,7 +159,7 @@ Partial Public Class frmSources
             Exit Function
         End If
 
-        If Char.IsNumber(ListInfo(2)) Then
+        If ListInfo.Length > 2 AndAlso Char.IsNumber(ListInfo(2)) Then
             Cell = ListInfo(2)
             RowIsCorrect = True
         End If

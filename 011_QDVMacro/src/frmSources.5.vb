@@ -98,7 +98,7 @@ Partial Public Class frmSources
       If (MyTaskList.Count = 0) Then
         lblPortee.Text = "Aucun poste de sélectionné"
       Else
-        If (MyTaskList.Count < ListView1.Items.Count) Then
+        If (MyTaskList.Count < ListView1.Items.Cast(Of ListViewItem)().Count(Function(i) i.Tag = "Minute")) Then
           lblPortee.Text = "Un ou plusieurs postes"
         Else
           lblPortee.Text = "Tout le devis"
@@ -199,7 +199,7 @@ Partial Public Class frmSources
     Dim Index As Integer
 
     ' A Shift+left click adds every selected task row. A plain left click toggles the focused row
-    ' in or out.
+    ' in or out, once, however many rows are selected.
     If ((Control.ModifierKeys And Keys.Shift) = Keys.Shift) And (e.Button = MouseButtons.Left) And Porte Then
       For Each lvi In ListView1.SelectedItems
         Index = lvi.Index
@@ -222,6 +222,7 @@ Partial Public Class frmSources
           MyTaskList.Remove(Index)
           ListView1.Items(Index).Selected = False
         End If
+        Exit For
       Next
       ShowSelected()
 
@@ -293,11 +294,15 @@ Partial Public Class frmSources
 
   Private Sub WorkbookView2_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles WorkbookView2.KeyDown
     WorkbookView2.GetLock()
-    ' Delete clears the last selected cell of WorkbookView2. range2 must already be set.
-    If e.KeyCode = Keys.Delete Then
-      range2.Value = ""
-    End If
-    WorkbookView2.ReleaseLock()
+    ' Delete clears the last selected cell of WorkbookView2. range2 must already be set; Finally
+    ' releases the lock even if it is not.
+    Try
+      If e.KeyCode = Keys.Delete Then
+        range2.Value = ""
+      End If
+    Finally
+      WorkbookView2.ReleaseLock()
+    End Try
   End Sub
 
   Private Sub WorkbookView2_CellEndEdit(ByVal sender As Object, ByVal e As SpreadsheetGear.Windows.Forms.CellEndEditEventArgs) Handles WorkbookView2.CellEndEdit
@@ -437,9 +442,8 @@ Partial Public Class frmSources
   Private Sub btnSave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSave.Click
     Dim filename As String
 
-    ' This assumes NameUsed is at least 4 characters long, because the last 4 are dropped. For
-    ' example, "Devis.abc" gives "Devis-param".
-    filename = Strings.Left(NameUsed, NameUsed.Length - 4) & "-param"
+    ' The extension of NameUsed is dropped. For example, "Devis.abc" gives "Devis-param".
+    filename = IO.Path.GetFileNameWithoutExtension(NameUsed) & "-param"
     WorkbookView2.GetLock()
     Try
       Dim File As String

@@ -29,7 +29,7 @@ Partial Public Class frmSources
 
             item1.Text = WorkbookView2.ActiveWorksheet.Range.Cells("E" & parametersRow + counter).Formula
             Col1Item1.Text = WorkbookView2.ActiveWorksheet.Range.Cells("F" & parametersRow + counter).Formula
-            item1.Tag = WorkbookView2.ActiveWorksheet.Range.Cells("G" & parametersRow + counter).Formula
+            item1.Tag = Val(WorkbookView2.ActiveWorksheet.Range.Cells("G" & parametersRow + counter).Formula)
 
             item1.SubItems.AddRange(New System.Windows.Forms.ListViewItem.ListViewSubItem() {Col1Item1})
 
@@ -68,7 +68,8 @@ Partial Public Class frmSources
                 ' IndexOf returns the first match, so for a repeated label only its first sheet
                 ' row is used.
                 Dim indexof As Integer = DefaultItemsLabels.IndexOf(item1.Text)
-                ' Items keep the Tag of 0 unless the sheet gives a non-zero value.
+                ' Items keep the Tag of 0 unless the sheet gives a non-zero value; Val reads an
+                ' empty or non-numeric cell as 0.
                 If DefaultItems.Items(indexof).Tag <> 0 Then
                     item1.Tag = DefaultItems.Items(indexof).Tag
 

@@ -69,22 +69,24 @@ Partial Public Class frmSources
                             Dim NameSheet As String = Verified(Task.GetFieldValue(Me("B", WBSItemVal)), 0)
                             WorkbookView1.ActiveWorkbook.Worksheets(SheetName).CopyAfter(WorkbookView1.ActiveWorkbook.Worksheets(posImportSheet + posit))
                             Dim exciste As Boolean = False
-                            ' Removes backslash and asterisk and cuts the name to 31 characters.
-                            ' An empty result falls back to the position number.
+                            ' Removes the characters a sheet name cannot hold (\ * / : ? [ ]) and
+                            ' cuts the name to 31 characters. An empty result falls back to the
+                            ' position number.
                             Dim sheetClean As String = NameSheet.Replace("\", "")
-                            sheetClean = sheetClean.Replace("*", "")
+                            sheetClean = sheetClean.Replace("*", "").Replace("/", "").Replace(":", "").Replace("?", "").Replace("[", "").Replace("]", "")
                             If Len(sheetClean) < 1 Then sheetClean = posit.ToString
                             If Len(sheetClean) > 31 Then sheetClean = sheetClean.Substring(0, 31)
                             ' Runs after the copy, so the new copy's own default name is among the
-                            ' names compared. On a clash, "(posit)" is appended.
+                            ' names compared, in any letter case. On a clash, "(posit)" is appended,
+                            ' the name cut so that it stays within 31 characters.
                             For Each Sheet As IWorksheet In WorkbookView1.ActiveWorkbook.Worksheets
-                                If Sheet.Name = sheetClean Then
+                                If UCase(Sheet.Name) = UCase(sheetClean) Then
                                     exciste = True
                                 End If
                             Next
 
                             Dim CurrentSheet As IWorksheet = WorkbookView1.ActiveWorkbook.Worksheets(posImportSheet + 1 + posit)
-                            CurrentSheet.Name = If(exciste = True, sheetClean & "(" & posit.ToString & ")", sheetClean)
+                            CurrentSheet.Name = If(exciste = True, Strings.Left(sheetClean, 29 - Len(posit.ToString)) & "(" & posit.ToString & ")", sheetClean)
 
                             If WBSItem <> "" Then WorkbookView1.ActiveWorkbook.Worksheets(posImportSheet + 1 + posit).Cells(WBSItem).Value = NameSheet
                             If WBSDescription <> "" Then WorkbookView1.ActiveWorkbook.Worksheets(posImportSheet + 1 + posit).Cells(WBSDescription).Value = Verified(Task.GetFieldValue(Me("B", WBSDescriptionVal)).Replace(vbCrLf, " "), 0)
@@ -100,9 +102,10 @@ Partial Public Class frmSources
                             Dim TotalPV As Double = If(WBSPV <> "", Task.GetFieldValue(Me("B", WBSPVVal)), Task.GetFieldValue("WBS_SellingPriceBeforeCoeffPerUnit"))
                             Dim TotalTask As Double = Task.GetFieldValue("LineSellingTotalPrice")
                             ' With CheckBox1 checked, every row target is scaled by TotalPV /
-                            ' TotalTask. For example, 1200 / 1000 gives a scale of 1.2. Otherwise
-                            ' the scale is 1, and the balancing row is never added.
-                            Dim RatioTotal As Double = If(CheckBox1.Checked = True, TotalPV / TotalTask, 1)
+                            ' TotalTask. For example, 1200 / 1000 gives a scale of 1.2. Otherwise,
+                            ' or when TotalTask is 0, the scale is 1, and the balancing row is never
+                            ' added.
+                            Dim RatioTotal As Double = If(CheckBox1.Checked = True And TotalTask <> 0, TotalPV / TotalTask, 1)
                             Dim ForcePV As Double = TotalPV
                             ' Format writes the price as text, not as a number.
                             If WBSPV <> "" Then WorkbookView1.ActiveWorkbook.Worksheets(posImportSheet + 1 + posit).Cells(WBSPV).Value = Format(ForcePV, "# ##0.00 €")
@@ -179,8 +182,8 @@ Partial Public Class frmSources
                                     Dim IdxColdecomp = 0
                                     ' The form's preferred component is adjusted unless its price
                                     ' is below 1. In that case the largest component is adjusted
-                                    ' instead.
-                                    If Lprices(Me.IdxColdecomp) < 1 Then
+                                    ' instead, when it has a column.
+                                    If Lprices(Me.IdxColdecomp) < 1 And Coldecomp(IdxColdecomp0) <> "" Then
                                         IdxColdecomp = IdxColdecomp0
                                     Else
                                         IdxColdecomp = Me.IdxColdecomp
@@ -211,10 +214,10 @@ Partial Public Class frmSources
                                         GoalSeekCash = 0
                                     End If
                                     Dim GoalSeek1 As Boolean = TargetGoal1.GoalSeek(GoalSeekCash, CashRange)
-                                    ' If goal seeking drove the chosen cell negative, that cell is
-                                    ' restored to its original price and the seek is retried on
-                                    ' the largest component.
-                                    If CashRange.Value < 0 Then
+                                    ' If goal seeking drove the preferred cell negative, that cell
+                                    ' is restored to its original price and the seek is retried on
+                                    ' the largest component, when that is another one with a column.
+                                    If CashRange.Value < 0 And IdxColdecomp <> IdxColdecomp0 And Coldecomp(IdxColdecomp0) <> "" Then
                                         CurrentSheet.Cells(Coldecomp(Me.IdxColdecomp) & NumRowA).Value = Lprices(Me.IdxColdecomp)
                                         CashRange = CurrentSheet.Cells(Coldecomp(IdxColdecomp0) & NumRowA)
                                         GoalSeek1 = TargetGoal1.GoalSeek(GoalSeekCash, CashRange)
@@ -231,8 +234,9 @@ Partial Public Class frmSources
                                 End If
                                 ' Runs after goal seeking, so the seek works on the full quantity.
                                 ' By-total tasks then show quantity per task unit. For example, a
-                                ' row quantity of 20 with a task quantity of 4 shows 5.
-                                CurrentSheet.Cells(ColQuantity & NumRowA).Value = If(ByTotal <> 1, ColQty, ColQty / Quantity)
+                                ' row quantity of 20 with a task quantity of 4 shows 5. A group
+                                ' header's default quantity of 1 is kept.
+                                If ColQuantity <> "" And Not (Dtype = 1 And ColQty = 0) Then CurrentSheet.Cells(ColQuantity & NumRowA).Value = If(ByTotal <> 1, ColQty, ColQty / Quantity)
 
 
                                 If Dtype = 2 Then GroupQty = GroupQty + 1
@@ -262,9 +266,9 @@ Partial Public Class frmSources
                                     ' row turns red.
                                     ErrorGoal1 = If(RatioTotal <> 1, Math.Abs(TotCalcule - ForcePV), 0)
                                     If ErrorGoal1 > 0.005 Then
-                                        CurrentSheet.Cells(ColDescription & NumRowA).Value = "Indiquer une description"
-                                        CurrentSheet.Cells(ColUnity & NumRowA).Value = "Ens"
-                                        CurrentSheet.Cells(ColQuantity & NumRowA).Value = 1
+                                        If ColDescription <> "" Then CurrentSheet.Cells(ColDescription & NumRowA).Value = "Indiquer une description"
+                                        If ColUnity <> "" Then CurrentSheet.Cells(ColUnity & NumRowA).Value = "Ens"
+                                        If ColQuantity <> "" Then CurrentSheet.Cells(ColQuantity & NumRowA).Value = 1
                                         Dim TargetGoal1 As IRange = CurrentSheet.Cells(ColTotal & NumRowA)
                                         ' IdxColdecomp here is the form's member, because the
                                         ' local one belongs to the row block above.
@@ -313,9 +317,9 @@ Partial Public Class frmSources
                 MessageBox.Show("Le fichier généré comporte peut être des erreurs de calcul (Valeurs négatives, valeurs forcées, problème d'arrondi...)" & vbCrLf & vbCrLf & "Regardez les postes : " & vbCrLf & ErrorGoal, "Erreur", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 ErrorGoal = ""
             End If
-            ' Drops the last four characters of NameUsed and appends a number from 0 to 9999. For
-            ' example, "Devis.xls" becomes something like "Devis4821.xlsx".
-            Dim SaveWorkbookName As String = Strings.Left(NameUsed, NameUsed.Length - 4)
+            ' Drops the extension of NameUsed and appends a number from 0 to 9999. For example,
+            ' "Devis.xls" becomes something like "Devis4821.xlsx".
+            Dim SaveWorkbookName As String = IO.Path.GetFileNameWithoutExtension(NameUsed)
             SaveWorkbookName = SaveWorkbookName & Int(Rnd() * 10000).ToString & ".xlsx"
 
             Try
@@ -329,8 +333,11 @@ Partial Public Class frmSources
                 ' 1 is DialogResult.OK.
                 If dr = 1 Then
                     WorkbookView1.GetLock()
-                    WorkbookView1.ActiveWorkbook.SaveAs(saveDialogueBox.FileName, FileFormat.OpenXMLWorkbook)
-                    WorkbookView1.ReleaseLock()
+                    Try
+                        WorkbookView1.ActiveWorkbook.SaveAs(saveDialogueBox.FileName, FileFormat.OpenXMLWorkbook)
+                    Finally
+                        WorkbookView1.ReleaseLock()
+                    End Try
                     Dim MsgMsRssLoad As Integer = MessageBox.Show("Le fichier " & saveDialogueBox.FileName & " a été enregistré correctement" & vbCrLf & "Voulez vous l'ouvrir ?", "Question", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
                     ' 6 is DialogResult.Yes. The saved file is opened in a visible Excel instance,
                     ' and that instance is quit if opening fails.
@@ -361,7 +368,7 @@ Partial Public Class frmSources
             End Try
         Else
             ' Save-only branch: saves the workbook as it stands, without regenerating anything.
-            Dim SaveWorkbookName As String = Strings.Left(NameUsed, NameUsed.Length - 4)
+            Dim SaveWorkbookName As String = IO.Path.GetFileNameWithoutExtension(NameUsed)
             SaveWorkbookName = SaveWorkbookName & Int(Rnd() * 10000).ToString & ".xlsx"
 
             Try
@@ -374,8 +381,11 @@ Partial Public Class frmSources
                 dr = saveDialogueBox.ShowDialog()
                 If dr = 1 Then
                     WorkbookView1.GetLock()
-                    WorkbookView1.ActiveWorkbook.SaveAs(saveDialogueBox.FileName, FileFormat.OpenXMLWorkbook)
-                    WorkbookView1.ReleaseLock()
+                    Try
+                        WorkbookView1.ActiveWorkbook.SaveAs(saveDialogueBox.FileName, FileFormat.OpenXMLWorkbook)
+                    Finally
+                        WorkbookView1.ReleaseLock()
+                    End Try
                     MessageBox.Show("Le fichier " & saveDialogueBox.FileName & " a été enregistré correctement", "Information", MessageBoxButtons.OK, MessageBoxIcon.Information)
                 End If
             Catch ex As Exception

@@ -30,13 +30,13 @@ Partial Public Class frmSources
 
         Dim Ratio As New List(Of Double)
 
-        ' The leading 0 shifts the list so the first added ratio sits at index 1, as Coldecomp(1)
-        ' does.
+        ' The leading 0 shifts the list so that Ratio(i) is the sum of Coldecomp(i), 0 for a
+        ' column left empty.
         Ratio.Add(0)  'Retire -1 à IdxColdecomp pour être juste
 
         'Set les ratios pour les colonnes à décomposer
         For i As Integer = 1 To 6
-            If Coldecomp(i) = "" Then Continue For
+            If Coldecomp(i) = "" Then Ratio.Add(0) : Continue For
             ' The group row gets the sum of its detail rows. It is then pasted over itself as a
             ' value, so goal seek can change it as a constant and it keeps its value once the
             ' detail rows are deleted below.
@@ -71,14 +71,14 @@ Partial Public Class frmSources
         ' With the original formula back, the total is computed again from the group row's own
         ' cells, so goal seek can move one of those cells until it reaches the detail total.
         Worksheet.Cells(ColTotal & Row1Group).Formula = StoreTotalCellFormula
-        Dim Pos As Integer = Ratio.FindIndex(Function(p) p < 1) 'Find first index with value <1
+        Dim Pos As Integer = Ratio.FindIndex(Function(p) p >= 1) 'Find first index with value >=1
         Dim errgg As Boolean
         If Pos > 0 Then 'Strictement positif dans le cas où toutes les autres colonnes seraient négatives
             Dim PosCell As Integer = 0
             Dim CelltoGoal As IRange
 
             ' When the main column sums to less than 1, the search works on the column found at
-            ' Pos instead of the main column.
+            ' Pos, the first one summing to 1 or more, instead of the main column.
             If Ratio(IdxColdecomp) < 1 Then 'Si colonne à décomposer < à 1
                 PosCell = Pos  'on cherche à obtenir positif dans une colonne positive
             Else

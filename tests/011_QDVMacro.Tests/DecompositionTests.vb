@@ -164,10 +164,11 @@ Public Class DecompositionTests
     End Sub
 
     ' Generates and saves as the user does (the dialog answered with Saved, Yes to open the file), then
-    ' reads the saved sheet back.
-    Private Function Generate(sheet As String) As IXLWorksheet
+    ' reads the saved sheet back; more steps may change the mapping first.
+    Private Function Generate(sheet As String, Optional more As Action = Nothing) As IXLWorksheet
         Open(Sub()
                  Prepare()
+                 more?.Invoke()
                  Answers.Enqueue(Saved)
                  Click("btnRun")
              End Sub)
@@ -255,6 +256,24 @@ Public Class DecompositionTests
     End Sub
 
     <Fact>
+    Public Sub ACtrlClickInTheScopeAddsTheClickedTaskToTheOthers()
+        Dim counts As New List(Of Integer)
+        Open(Sub()
+                 Dim view = Find(Of ListView)("ListView1")
+                 Click("btnSelection")
+                 Menu(view.ContextMenuStrip, "Ne rien sélectionner")
+                 ' A click on 1.1, then a Ctrl+click on 2, which leaves 1.1 selected.
+                 For Each row In {1, 3}
+                     view.Items(row).Selected = True
+                     view.FocusedItem = view.Items(row)
+                     Raise(view, "OnMouseClick", New MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0))
+                     counts.Add(view.SelectedIndices.Count)
+                 Next
+             End Sub)
+        Assert.Equal({1, 2}, counts)
+    End Sub
+
+    <Fact>
     Public Sub EditionLinksTemplateCellsAndTheMappingSheetTakesItsEntries()
         Dim links As New List(Of String), menus As String() = Nothing, marks As New List(Of String), fill = ""
         Open(Sub()
@@ -286,6 +305,16 @@ Public Class DecompositionTests
     End Sub
 
     <Fact>
+    Public Sub AReferenceWithASingleDollarFailsItsCheck()
+        Dim checks As New List(Of Boolean)
+        Open(Sub()
+                 Dim cell = "$B7", row = "$B7"
+                 checks.AddRange({Form.CellIsCorrect(cell), Form.RowIsCorrect(row)})
+             End Sub)
+        Assert.Equal({False, False}, checks)
+    End Sub
+
+    <Fact>
     Public Sub SavedParametersAreReadBackWithTheirCategories()
         Dim afterCancel = 0, restored As String() = Nothing
         Open(Sub()
@@ -306,6 +335,27 @@ Public Class DecompositionTests
         Assert.Equal({"MO-01"}, restored)
         Assert.Single(Shown)
         Assert.StartsWith("Le fichier " & Params & " a été lu correctement", Shown(0))
+    End Sub
+
+    <Fact>
+    Public Sub ReadTakesItemsWithoutCategoryInTheFileAsNotAssigned()
+        Dim unassigned As String() = Nothing
+        Open(Sub()
+                 Assign("3ème colonne à décomposer", "MO-01")
+                 Answers.Enqueue(Params)
+                 Click("btnSave")
+                 ' The categories are erased from the file by hand.
+                 Using book As New XLWorkbook(Params)
+                     book.Worksheet("Mapping").Range("G51:G70").Clear()
+                     book.Save()
+                 End Using
+                 Answers.Enqueue(Params)
+                 Click("btnLoad")
+                 Find(Of Elegant.Ui.ComboBox)("ComboBox1").SelectedIndex = 0
+                 unassigned = List()
+             End Sub)
+        Assert.StartsWith("Le fichier " & Params & " a été lu correctement", Assert.Single(Shown))
+        Assert.Contains("MO-01", unassigned)
     End Sub
 
     <Fact>
@@ -401,14 +451,52 @@ Public Class DecompositionTests
         Assert.Equal({150.0}, Numbers(sheet, "H17"))
     End Sub
 
-    <Fact>
-    Public Sub GroupedMinuteRowsCollapseIntoTheirHeader()
+    <Theory, InlineData("1"), InlineData("0")>
+    Public Sub GroupedMinuteRowsCollapseIntoTheirHeader(quantity As String)
+        File.WriteAllText(Estimate, File.ReadAllText(Estimate).Replace("Double"">1</Field><Field Name=""IsGroupHeader"" Type=""Int32"">1", "Double"">" & quantity & "</Field><Field Name=""IsGroupHeader"" Type=""Int32"">1"))
         Selection = "0004"
         Dim sheet = Generate("2")
-        ' The header keeps the sums of its detail rows' columns; the balancing row follows it.
+        ' The header, one unit even without quantity, sums its detail rows' columns, the main one (E)
+        ' goal-seeked so that its total is theirs (25); the balancing row follows it.
         Assert.Equal({"Enduit projeté", "Ens", ""}, {"A11", "B11", "A12"}.Select(Function(c) sheet.Cell(c).GetFormattedString()))
-        Assert.Equal({40, 10}, Numbers(sheet, "E11:F11"))
+        Assert.Equal({1, 25, 15, 10}, Numbers(sheet, "C11:F11"))
+        Assert.Equal({25.0}, Numbers(sheet, "H11"))
         Assert.DoesNotContain(sheet.CellsUsed(), Function(c) {"Enduit", "Application"}.Contains(c.GetFormattedString()))
+    End Sub
+
+    <Fact>
+    Public Sub ABreakdownColumnLeftEmptyBeforeTheMainOneKeepsTheOthersInStep()
+        Selection = "0004"
+        ' The second column is left empty; F, the main one, is the third.
+        Dim sheet = Generate("2", Sub()
+                                      Link("C28 $F:$F")
+                                      View(2).ActiveWorksheet.Cells("C27").Select()
+                                      Raise(View(2), "OnKeyDown", New KeyEventArgs(Keys.Delete))
+                                      Type(28, 3, "")
+                                      Find(Of Elegant.Ui.ComboBox)("ComboBox1").SelectedIndex = 2
+                                      Assign("3ème colonne à décomposer", List())
+                                  End Sub)
+        Assert.Equal({15, 10}, Numbers(sheet, "E11:F11"))
+    End Sub
+
+    <Fact>
+    Public Sub AnItemInAColumnTheTemplateLacksIsBrokenDownOnTheMainOne()
+        Selection = "0003"
+        ' Mortier goes to the third column, which the mapping leaves empty.
+        Dim sheet = Generate("1.2", Sub()
+                                        Find(Of Elegant.Ui.ComboBox)("ComboBox1").SelectedIndex = 2
+                                        Assign("3ème colonne à décomposer", "MAT-04")
+                                    End Sub)
+        Assert.Equal({50, 0}, Numbers(sheet, "E13:F13"))
+        Assert.Equal({62.25}, Numbers(sheet, "H17"))
+    End Sub
+
+    <Fact>
+    Public Sub SheetNamesDropWhatASheetCannotHoldAndStayWithin31Characters()
+        ' Two task items with a slash, past 31 characters, the same but for the letter case.
+        File.WriteAllText(Estimate, File.ReadAllText(Estimate).Replace(">1.1<", ">Lot A/1 - gros oeuvre et murs porteurs<").Replace(">1.2<", ">LOT A/1 - GROS OEUVRE ET MURS PORTEURS<"))
+        Generate("2")
+        Assert.Equal({"Garde", "Modele", "Lot A1 - gros oeuvre et murs po", "LOT A1 - GROS OEUVRE ET MURS(2)", "2"}, New XLWorkbook(Saved).Worksheets.Select(Function(s) s.Name))
     End Sub
 
     <Fact>
