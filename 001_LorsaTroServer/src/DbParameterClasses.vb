@@ -153,8 +153,8 @@ Public Class DbParameterCollectionService
     End Function
 
     Public Overrides Function Contains(value As String) As Boolean
-        ' This matches the parameter names, as GetParameter does.
-        Return Not Me.parametersList.FirstOrDefault(Function(p) p.ParameterName IsNot Nothing AndAlso p.ParameterName = value) Is Nothing
+        ' This matches the parameter names, as IndexOf(parameterName) does.
+        Return Me.IndexOf(value) <> -1
     End Function
 
     Public Overrides Sub CopyTo(array As Array, index As Integer)
