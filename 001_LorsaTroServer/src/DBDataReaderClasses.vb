@@ -46,14 +46,14 @@ Public Class DBDataReaderService
 
     End Function
 
-    Public Overrides Function GetOrdinal(p1 As String) As Integer
+    Public Overrides Function GetOrdinal(name As String) As Integer
         If dict.Count = 0 Then
             Return 0
         Else
             ' Lookup is case-insensitive against the first row's keys. With no rows, every
             ' name maps to 0.
             Dim cols = dict(0).Keys.Select(Function(ks) ks.ToLower).ToList
-            Dim pos = cols.IndexOf(p1.ToLower)
+            Dim pos = cols.IndexOf(name.ToLower)
             If pos = -1 Then
                 Return -1
             Else
@@ -63,7 +63,7 @@ Public Class DBDataReaderService
 
     End Function
 
-    Public Overrides Function GetValue(p1 As Integer) As Object
+    Public Overrides Function GetValue(ordinal As Integer) As Object
         If dict.Count = 0 Then
             Return Nothing
         ElseIf dict.Count < index Then
@@ -73,11 +73,11 @@ Public Class DBDataReaderService
             ' use the first row's. All rows must therefore list their keys in the same order.
             Dim cols = dict(index).Keys.ToList
 
-            Return dict(index).Item(cols(p1))
+            Return dict(index).Item(cols(ordinal))
         End If
 
     End Function
-    Public Overrides Function GetInt32(p1 As Integer) As Integer
+    Public Overrides Function GetInt32(ordinal As Integer) As Integer
         If dict.Count = 0 Then
             Return 0
         ElseIf dict.Count < index Then
@@ -88,12 +88,12 @@ Public Class DBDataReaderService
             ' Convert.ToInt32 turns null into 0 and parses numeric strings. It rounds
             ' fractions to even, so 2.5 gives 2 and 3.5 gives 4. Values out of range throw
             ' OverflowException.
-            Return Convert.ToInt32(dict(index).Item(cols(p1)))
+            Return Convert.ToInt32(dict(index).Item(cols(ordinal)))
         End If
 
     End Function
 
-    Public Overrides Function GetInt64(p1 As Integer) As Long
+    Public Overrides Function GetInt64(ordinal As Integer) As Long
         If dict.Count = 0 Then
             Return 0
         ElseIf dict.Count < index Then
@@ -101,12 +101,12 @@ Public Class DBDataReaderService
         Else
             Dim cols = dict(index).Keys.ToList
 
-            Return Convert.ToInt64(dict(index).Item(cols(p1)))
+            Return Convert.ToInt64(dict(index).Item(cols(ordinal)))
         End If
 
     End Function
 
-    Public Overrides Function GetDouble(p1 As Integer) As Double
+    Public Overrides Function GetDouble(ordinal As Integer) As Double
         If dict.Count = 0 Then
             Return 0
         ElseIf dict.Count < index Then
@@ -115,12 +115,12 @@ Public Class DBDataReaderService
             Dim cols = dict(index).Keys.ToList
 
             ' A null value converts to 0.
-            Return Convert.ToDouble(dict(index).Item(cols(p1)))
+            Return Convert.ToDouble(dict(index).Item(cols(ordinal)))
         End If
 
     End Function
 
-    Public Overrides Function GetString(p1 As Integer) As String
+    Public Overrides Function GetString(ordinal As Integer) As String
         If dict.Count = 0 Then
             Return Nothing
         ElseIf dict.Count < index Then
@@ -129,12 +129,12 @@ Public Class DBDataReaderService
             Dim cols = dict(index).Keys.ToList
 
             ' A null value throws NullReferenceException here instead of returning Nothing.
-            Return dict(index).Item(cols(p1)).ToString
+            Return dict(index).Item(cols(ordinal)).ToString
         End If
 
     End Function
 
-    Public Overrides Function GetByte(p1 As Integer) As Byte
+    Public Overrides Function GetByte(ordinal As Integer) As Byte
         If dict.Count = 0 Then
             Return 0
         ElseIf dict.Count < index Then
@@ -143,7 +143,7 @@ Public Class DBDataReaderService
             Dim cols = dict(index).Keys.ToList
 
             ' CByte rounds fractions to even and throws OverflowException outside 0 to 255.
-            Return CByte(dict(index).Item(cols(p1)))
+            Return CByte(dict(index).Item(cols(ordinal)))
         End If
 
     End Function
@@ -151,7 +151,7 @@ Public Class DBDataReaderService
     ''' <summary>
     ''' This is positional access to the current row, with the same rules as GetValue.
     ''' </summary>
-    Default Public ReadOnly Property ReadProp(p1 As Integer) As Object
+    Default Public ReadOnly Property ReadProp(ordinal As Integer) As Object
         Get
             If dict.Count = 0 Then
                 Return Nothing
@@ -160,7 +160,7 @@ Public Class DBDataReaderService
             Else
                 Dim cols = dict(index).Keys.ToList
 
-                Return dict(index).Item(cols(p1))
+                Return dict(index).Item(cols(ordinal))
             End If
         End Get
     End Property
