@@ -259,11 +259,11 @@ Public Class DBDataReaderService
         Else
             ' This fills the slots that both the array and the current row have, in key order,
             ' and returns how many.
-            Dim cols = dict(index).Values.ToList
-            Dim count = Math.Min(values.Count, cols.Count)
+            Dim rowValues = dict(index).Values.ToList
+            Dim count = Math.Min(values.Count, rowValues.Count)
 
             For i = 0 To count - 1
-                values(i) = cols.ElementAt(i)
+                values(i) = rowValues.ElementAt(i)
             Next
 
             Return count
