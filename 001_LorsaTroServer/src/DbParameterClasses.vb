@@ -167,7 +167,7 @@ Public Class DbParameterCollectionService
     End Property
 
     Public Overrides Function GetEnumerator() As IEnumerator
-        Return DirectCast(Me.parametersList.GetEnumerator(), IEnumerator)
+        Return Me.parametersList.GetEnumerator()
     End Function
 
     Protected Overrides Function GetParameter(index As Integer) As DbParameter
