@@ -52,7 +52,7 @@ Public Class DBDataReaderService
         Else
             ' Lookup is case-insensitive against the first row's keys. With no rows, every
             ' name maps to 0.
-            Dim cols = dict(0).Keys.Select(Function(ks) ks.ToLower).ToList
+            Dim cols = dict(0).Keys.Select(Function(key) key.ToLower).ToList
             Dim pos = cols.IndexOf(name.ToLower)
             If pos = -1 Then
                 Return -1
