@@ -112,7 +112,7 @@ namespace Custom_Connection
 
 				try
 				{
-					WebServiceAnswer = webClient.DownloadString(Convert.ToString(Convert.ToString(Convert.ToString(url + "rest/getthemuserprofile?templatetype=") + TemplateID + "&userlogin=") + UserLogin));
+					WebServiceAnswer = webClient.DownloadString(url + "rest/getthemuserprofile?templatetype=" + TemplateID + "&userlogin=" + UserLogin);
 
 					WebServiceAnswer = WebServiceAnswer.Replace("{\"", "").Replace("\"}", "").Trim();
 
