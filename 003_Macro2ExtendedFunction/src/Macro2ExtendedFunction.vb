@@ -476,8 +476,8 @@ Public Class Macro2ExtendedFunction
 
 
         ' To append just one file, do this:
-        Dim bSuppressSubDirReferences As Boolean = False
-        success = zip.AppendOneFileOrDir(FileToAppend, bSuppressSubDirReferences)
+        Dim saveExtraPath As Boolean = False
+        success = zip.AppendOneFileOrDir(FileToAppend, saveExtraPath)
         If (success <> -1) Then
             zip.Dispose()
             Return success
