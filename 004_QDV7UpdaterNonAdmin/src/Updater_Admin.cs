@@ -86,7 +86,7 @@ namespace QDV7_Updater_NonAdmin
 						        string[] s = Microsoft.VisualBasic.Strings.Split(strQDVDir + "\\", "\\", -1, Microsoft.VisualBasic.Constants.vbBinaryCompare);
 						        string sNewPath = s[0].Trim();
 						        
-						        for (int i = 1, loopTo = Information.UBound(s, 1); i <= loopTo; i++) {
+						        for (int i = 1; i <= Information.UBound(s, 1); i++) {
                                     if (!s[i].Trim().Equals("")) {
                                         if (!Directory.Exists(sNewPath + "\\" + s[i].Trim())) {
                                             try {
@@ -163,8 +163,7 @@ namespace QDV7_Updater_NonAdmin
 								try {
 									// Write QDVUpdateOptions.inf
 									swOptionsFile = new StreamWriter(strQDVDir + "\\QDVUpdateOptions.inf", false);
-									var strUdpate_OfficialBeta = strOfficialBeta.Trim().ToUpper();
-									switch (strUdpate_OfficialBeta) {
+									switch (strOfficialBeta.Trim().ToUpper()) {
 										case "BETA": {
 												swOptionsFile.WriteLine("AUTOMATIC_OFFICIAL_AND_BETA");
 												break;
