@@ -195,9 +195,9 @@ namespace QDV7_Updater_NonAdmin
                             {
                                 try
                                 {
-                                    StreamReader ask = new StreamReader(Application.StartupPath + "\\MustSwitchServerAddress.inf");
-                                    mustSwitchServerAddress = ask.ReadLine() ?? "";
-                                    ask.Close();
+                                    StreamReader sr = new StreamReader(Application.StartupPath + "\\MustSwitchServerAddress.inf");
+                                    mustSwitchServerAddress = sr.ReadLine() ?? "";
+                                    sr.Close();
                                 }
                                 catch (Exception ex)
                                 {
