@@ -153,8 +153,7 @@ Public Class MainForm
         If chkLoadTreeTable.Checked = False Then exludeTables.Add("TreeTable")
         ' The combo index is cast straight to PublishViewsOn, so the item order must match the
         ' enum order.
-        Dim migrateSettings As New Settings(txtSourcePath.Text, txtTargetPath.Text, rbReplaceAllData.Checked, exludeTables, CType(cmbPublishViewsOn.SelectedIndex, PublishViewsOn))
-        Return migrateSettings
+        Return New Settings(txtSourcePath.Text, txtTargetPath.Text, rbReplaceAllData.Checked, exludeTables, CType(cmbPublishViewsOn.SelectedIndex, PublishViewsOn))
     End Function
 
     Private Sub BackgroundWorker1_DoWork(sender As Object, e As System.ComponentModel.DoWorkEventArgs) Handles BackgroundWorker1.DoWork
