@@ -16,7 +16,7 @@ Public Class MainForm
         rbReplaceAllData.Checked = My.Settings.ReplaceAllData
         ' SelectedIndex must be within the four items, or an ArgumentOutOfRangeException is
         ' thrown.
-        cmbPublishViewsOn.SelectedIndex = CInt(My.Settings.PublishViewsOn)
+        cmbPublishViewsOn.SelectedIndex = My.Settings.PublishViewsOn
         chkLoadSettingsTable.Checked = My.Settings.ReplaceDatabaseDefinition
         chkLoadFieldNamesTable.Checked = My.Settings.ReplaceColumnsDefinition
         chkLoadTreeTable.Checked = My.Settings.AppendToTreeStructure
