@@ -335,7 +335,7 @@ Public Class MigrateQDVDatabases
     ''' <summary>
     ''' Liefert die Tabellenname/Tree-ID zurück, sofern Manufacturer übernommen werden soll.
     ''' </summary>
-    Private Function PublishDatabase(dbFiles As IEnumerable(Of FileInfo), viewNames As List(Of String), tableName As String, viewsOn As PublishViewsOn)
+    Private Function PublishDatabase(dbFiles As IEnumerable(Of FileInfo), viewNames As List(Of String), tableName As String, viewsOn As PublishViewsOn) As Dictionary(Of String, Integer)
         ' Returns an empty map when views are not published, so every TreeTable row later gets
         ' tree ID 1.
         If (_settings.PublishViewsOn <> PublishViewsOn.None) Then
@@ -394,7 +394,7 @@ Public Class MigrateQDVDatabases
         Next
     End Sub
 
-    Private Function GetTableAdapter(conMgr As ConnectionManager, tableName As String) As Object
+    Private Function GetTableAdapter(conMgr As ConnectionManager, tableName As String) As TableAdapter
         Dim ta As New TableAdapter(conMgr, tableName, False, Nothing, "RowID")
         ta.Transaction = conMgr.Transaction
         AddTableColumnsToTableAdapter(conMgr, tableName, ta)
