@@ -147,13 +147,13 @@ Public Class VsConnector
             ' Only when both versions parse and the bundled one is higher, e.g. 1.3.0 over
             ' 1.2.0, is an upgrade offered. If the user declines, launching goes on with the
             ' installed extension.
-            Dim data As VsExtensionData = extensionsInfo.GetInstalledQdvVsixData()
-            If data IsNot Nothing Then
-                Dim data2 As VsExtensionData = extensionsInfo.GetVsixDataFromVsix(vsixPath, MacroOwner.QdvApi)
-                If data2 IsNot Nothing Then
-                    Dim version As Version = Nothing
-                    Dim version2 As Version = Nothing
-                    If Version.TryParse(data.Version, version) AndAlso Version.TryParse(data2.Version, version2) AndAlso version2.CompareTo(version) > 0 Then
+            Dim installedData As VsExtensionData = extensionsInfo.GetInstalledQdvVsixData()
+            If installedData IsNot Nothing Then
+                Dim bundledData As VsExtensionData = extensionsInfo.GetVsixDataFromVsix(vsixPath, MacroOwner.QdvApi)
+                If bundledData IsNot Nothing Then
+                    Dim installedVersion As Version = Nothing
+                    Dim bundledVersion As Version = Nothing
+                    If Version.TryParse(installedData.Version, installedVersion) AndAlso Version.TryParse(bundledData.Version, bundledVersion) AndAlso bundledVersion.CompareTo(installedVersion) > 0 Then
                         Dim newerMessage As String = String.Format(Resources.NewerVsixExists, Devenv.DisplayName)
                         Dim prompt As String = newerMessage & vbCrLf & vbCrLf & Resources.WantToInstallRightNow
                         If Common.MsgBox(prompt, MsgBoxStyle.YesNo Or MsgBoxStyle.Critical Or MsgBoxStyle.Question, Resources.QDVExtensionRequired, MsgBoxResult.Yes) = MsgBoxResult.Yes Then
