@@ -346,12 +346,12 @@ Public Class VsConnector
                             Common.MsgBox(Resources.NeedValidLicense, MsgBoxStyle.Exclamation, Resources.ValidLicense, CType(0, MsgBoxResult))
                         End If
                     End If
-                    Dim flag As Boolean = True
+                    Dim mustSave As Boolean = True
                     ' The question is asked only when the macro is editable now and the
                     ' project is not. Declining skips the save, but the DLL check below still
                     ' runs.
                     If MacroOwner.IsMacroEditableInQdv(MacroName, MacroId) AndAlso Not VsProject.IsProjectEditableInQdv(projectFile) AndAlso Common.MsgBox(Resources.MacroWillNotBeEditableInQdv, MsgBoxStyle.YesNo Or MsgBoxStyle.Question, Resources.MacroWillNotBeEditableInQdvTitle, MsgBoxResult.Yes) <> MsgBoxResult.Yes Then
-                        flag = False
+                        mustSave = False
                     End If
                     Dim startupPath As String = CommonUtility.ApplicationStartupPath()
                     Dim list As List(Of String) = FindUnknownDllReferences(projectFile)
@@ -361,12 +361,12 @@ Public Class VsConnector
                     While list.Count > 0
                         Dim dllList As String = String.Join(vbCrLf, list)
                         If Common.MsgBox(String.Format(Resources.ExternalDllsNeedToBeCopied, startupPath, dllList), MsgBoxStyle.RetryCancel Or MsgBoxStyle.Critical, Resources.ExternalDllsNeedToBeCopiedTitle, MsgBoxResult.Cancel) <> MsgBoxResult.Retry Then
-                            flag = False
+                            mustSave = False
                             Exit While
                         End If
                         list = FindUnknownDllReferences(projectFile)
                     End While
-                    If flag Then
+                    If mustSave Then
                         ' This flag and the license check are the only ways this path differs
                         ' from SaveMacroFromVisualStudioInternal.
                         macro.SaveToMacroContainer(MacroOwner, True)
@@ -390,21 +390,21 @@ Public Class VsConnector
         Try
             If File.Exists(projectFile) Then
                 Using macro As QdvMacro = QdvMacro.CreateFromVsProject(MacroName, MacroId, projectFile, MacroOwner.QdvApi, 3)
-                    Dim flag As Boolean = True
+                    Dim mustSave As Boolean = True
                     If MacroOwner.IsMacroEditableInQdv(MacroName, MacroId) AndAlso Not VsProject.IsProjectEditableInQdv(projectFile) AndAlso Common.MsgBox(Resources.MacroWillNotBeEditableInQdv, MsgBoxStyle.YesNo Or MsgBoxStyle.Question, Resources.MacroWillNotBeEditableInQdvTitle, MsgBoxResult.Yes) <> MsgBoxResult.Yes Then
-                        flag = False
+                        mustSave = False
                     End If
                     Dim startupPath As String = CommonUtility.ApplicationStartupPath()
                     Dim list As List(Of String) = FindUnknownDllReferences(projectFile)
                     While list.Count > 0
                         Dim dllList As String = String.Join(vbCrLf, list)
                         If Common.MsgBox(String.Format(Resources.ExternalDllsNeedToBeCopied, startupPath, dllList), MsgBoxStyle.RetryCancel Or MsgBoxStyle.Critical, Resources.ExternalDllsNeedToBeCopiedTitle, MsgBoxResult.Cancel) <> MsgBoxResult.Retry Then
-                            flag = False
+                            mustSave = False
                             Exit While
                         End If
                         list = FindUnknownDllReferences(projectFile)
                     End While
-                    If flag Then
+                    If mustSave Then
                         macro.SaveToMacroContainer(MacroOwner, False)
                     End If
                 End Using
