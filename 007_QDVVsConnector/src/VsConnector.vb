@@ -92,9 +92,9 @@ Public Class VsConnector
     ''' </summary>
     Private Function FindUnknownDllReferences(projectFile As String) As List(Of String)
         Dim list As New List(Of String)()
-        For Each current As String In VsProject.GetReferencesFromVsProject(projectFile)
-            If current.Length <> Path.GetFileName(current).Length Then
-                list.Add(current & ".dll")
+        For Each reference As String In VsProject.GetReferencesFromVsProject(projectFile)
+            If reference.Length <> Path.GetFileName(reference).Length Then
+                list.Add(reference & ".dll")
             End If
         Next
         Return list
