@@ -311,10 +311,8 @@ Public Class VsConnector
                 contextForUserMacros.UserDefinedObject = Nothing
                 MacroOwner.RunCompiledNormalMacro(macroAssemblyPath, execProblems, contextForUserMacros, True, False)
                 If Not IsNothing(execProblems) Then
-                    Dim text As String = ""
                     ' Only the first reported problem is shown.
-                    text = execProblems(0)
-                    MessageBox.Show(activeForm, String.Format(Resources.ErrorsReportedMacro, MacroName, vbCrLf, text), "", MessageBoxButtons.OK, MessageBoxIcon.Hand)
+                    MessageBox.Show(activeForm, String.Format(Resources.ErrorsReportedMacro, MacroName, vbCrLf, execProblems(0)), "", MessageBoxButtons.OK, MessageBoxIcon.Hand)
                 End If
             Else
                 MessageBox.Show(activeForm, String.Format(Resources.CompiledAssemblyCouldntBeFound, macroAssemblyPath), "", MessageBoxButtons.OK, MessageBoxIcon.Hand)

@@ -143,7 +143,7 @@ Public Class VsSetupConfiguration
 
         ' InstanceId is random on every call, so pre-2017 ids differ between enumerations and
         ' cannot be matched across them.
-        Dim instance = New VsSetupInstance() With {
+        Return New VsSetupInstance() With {
             .DevenvPath = devenv,
             .DisplayName = displayName,
             .ExtensionsFolder = extensionsDir,
@@ -151,8 +151,6 @@ Public Class VsSetupConfiguration
             .Version = version,
             .InstanceId = Guid.NewGuid().ToString("N")
         }
-
-        Return instance
 
     End Function
 
