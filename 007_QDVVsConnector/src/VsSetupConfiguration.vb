@@ -118,7 +118,7 @@ Public Class VsSetupConfiguration
 
         Try
             ' Other COM errors, and a negative HRESULT from the fallback, propagate to the caller.
-            Return DirectCast(New SetupConfiguration(), ISetupConfiguration)
+            Return New SetupConfiguration()
 
         Catch ex As COMException When ex.HResult = REGDB_E_CLASSNOTREG
             Dim query As ISetupConfiguration = Nothing
