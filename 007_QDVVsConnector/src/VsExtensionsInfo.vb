@@ -103,8 +103,8 @@ Friend MustInherit Class VsExtensionsInfo
     ''' </summary>
     Private Function GetInstalledExtensionData(ByVal vsixId As String, ByVal location As String) As VsExtensionData
         Try
-            Dim vsixFilePaths = IO.Directory.GetFiles(location, "extension.vsixmanifest", IO.SearchOption.AllDirectories)
-            For Each vsixmanifestpath In vsixFilePaths
+            Dim manifestPaths = IO.Directory.GetFiles(location, "extension.vsixmanifest", IO.SearchOption.AllDirectories)
+            For Each vsixmanifestpath In manifestPaths
                 Dim extensionData = GetVsixDataFromManifest(vsixmanifestpath)
                 If extensionData IsNot Nothing Then
                     If extensionData.VsixId.ToLower = vsixId.ToLower Then
