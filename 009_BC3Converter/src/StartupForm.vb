@@ -111,7 +111,7 @@ Public Class StartupForm
                 ' The segment count is therefore the depth, with "Main Node" as 1 and first-level
                 ' chapters as 2.
                 Dim CurrentLevel As Integer = SplitPath.Length
-                Dim tmpQuantity As Double, tmpPrice As Double
+                Dim tmpFactor As Double, tmpEfficiency As Double
                 CloseGroups(PreviousLevel, CurrentLevel, Row, LevelRowMapping)
 
                 LevelRowMapping(CurrentLevel) = Row
@@ -142,10 +142,10 @@ Public Class StartupForm
                 ' the text parses back. Every node here has such a tooltip because the root is not
                 ' in NodeList.
                 tmpArray = Split(TheNode.ToolTipText.Replace("Factor:", ""), "Rendimiento:")
-                tmpQuantity = CDbl(tmpArray(0).Trim)
-                tmpPrice = CDbl(tmpArray(1).Trim)
-                .Cells(Row, 30).Value = tmpPrice
-                .Cells(Row, 31).Value = tmpQuantity
+                tmpFactor = CDbl(tmpArray(0).Trim)
+                tmpEfficiency = CDbl(tmpArray(1).Trim)
+                .Cells(Row, 30).Value = tmpEfficiency
+                .Cells(Row, 31).Value = tmpFactor
                 ' Puts the text in a column chosen by depth, e.g. a level-2 node goes to column 1
                 ' (B). A chapter is also marked at depth column + 16, and anything else in column
                 ' 25 (Z).
