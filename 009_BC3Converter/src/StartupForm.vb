@@ -37,8 +37,7 @@ Public Class StartupForm
                 theReader = New IO.StreamReader(openFileDialog1.FileName, theEncoding)
                 ListBox1.Items.Clear()
                 Do While Not theReader.EndOfStream
-                    Dim tmp As String = theReader.ReadLine()
-                    ListBox1.Items.Add(tmp)
+                    ListBox1.Items.Add(theReader.ReadLine())
                 Loop
                 Me.WorkbookView1.ActiveWorkbookSet.BackgroundCalculation = False
                 ' Each import reopens the template from the program folder, so no rows from a
