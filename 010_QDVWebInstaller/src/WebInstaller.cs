@@ -244,9 +244,9 @@ namespace QDV_Web_Installer
 
                     if (Operators.CompareString(webcontrol.Document.Title, "Update_QDV7_File:" + remoteTable[1] + partName, false) == 0)
                     {
-                        int SaveMaxNumberOfChunks = ChunkNumberIndex;
+                        int savedChunkNumberIndex = ChunkNumberIndex;
                         ChunkNumberIndex = 0;
-                        int saveChunkNumberIndex = MaxNumberOfChunks;
+                        int savedMaxNumberOfChunks = MaxNumberOfChunks;
                         MaxNumberOfChunks = 0;
                         string content = "";
                         MemoryStream strmDocument = (MemoryStream)webcontrol.DocumentStream;
@@ -334,9 +334,9 @@ namespace QDV_Web_Installer
                                 ProjectData.ClearProjectError();
                             }
 
-                            if (saveChunkNumberIndex == SaveMaxNumberOfChunks)
+                            if (savedMaxNumberOfChunks == savedChunkNumberIndex)
                             {
-                                ReassembleFiles(ApplicationTempPath + GetFilePart(remoteTable[1]), ApplicationTempPath + remoteTable[0], SaveMaxNumberOfChunks);
+                                ReassembleFiles(ApplicationTempPath + GetFilePart(remoteTable[1]), ApplicationTempPath + remoteTable[0], savedChunkNumberIndex);
                                 if (remoteTable.Length <= 6)
                                 {
                                     FilesToBeDownloaded[DownloadingIndex] = FilesToBeDownloaded[DownloadingIndex] + "|DOWNLOADED";
