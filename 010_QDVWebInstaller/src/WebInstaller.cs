@@ -689,14 +689,14 @@ namespace QDV_Web_Installer
             }
 
             // 32 - 64 bits selector
-            bool ofixe64 = false;
+            bool is64Bits = false;
             if (System.IntPtr.Size == 8)
             {
-                ofixe64 = true;
+                is64Bits = true;
             }
             else
             {
-                ofixe64 = false;
+                is64Bits = false;
             }
 
             int loopTo = checked(global::Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(RemoteFileList.Length - 1));
@@ -706,12 +706,12 @@ namespace QDV_Web_Installer
                 {
                     bool OkInstall = true;
                     // детектор версий 32 и 64 бит
-                    if (Strings.InStr(RemoteFileList[i], @"\32 bits\") > 0 & ofixe64)
+                    if (Strings.InStr(RemoteFileList[i], @"\32 bits\") > 0 & is64Bits)
                     {
                         OkInstall = false;
                         // Should be 64
                     }
-                    else if (Strings.InStr(RemoteFileList[i], @"\64 bits\") > 0 & !ofixe64)
+                    else if (Strings.InStr(RemoteFileList[i], @"\64 bits\") > 0 & !is64Bits)
                     {
                         OkInstall = false;
                         // Should be 32
