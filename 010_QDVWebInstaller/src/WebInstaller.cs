@@ -459,7 +459,7 @@ namespace QDV_Web_Installer
             try
             {
                 int i = 0;
-                foreach (Process proc1 in Localp)
+                foreach (Process proc in Localp)
                 {
                     i += 1;
                     if (i > 10)
@@ -467,7 +467,7 @@ namespace QDV_Web_Installer
                         break;
                     }
 
-                    proc1.Kill();
+                    proc.Kill();
                     Thread.Sleep(2000);
                 }
             }
@@ -857,7 +857,7 @@ namespace QDV_Web_Installer
             try
             {
                 int i = 0;
-                foreach (Process proc2 in Localp)
+                foreach (Process proc in Localp)
                 {
                     i += 1;
                     if (i > 10)
@@ -865,7 +865,7 @@ namespace QDV_Web_Installer
                         break;
                     }
 
-                    proc2.Kill();
+                    proc.Kill();
                     Thread.Sleep(2000);
                 }
             }
