@@ -174,8 +174,7 @@ namespace QDV_Web_Installer
                 if (Operators.CompareString(documentTitle, TitleShouldBe, false) == 0 & (Operators.CompareString(QDVorPromoPlus, "QDV", false) == 0 & Operators.CompareString(TitleShouldBe, "Installer_QDV7", false) == 0 |
  Operators.CompareString(QDVorPromoPlus, "PROMO+", false) == 0 & Operators.CompareString(TitleShouldBe, "Installer_PROMOPLUS", false) == 0))
                 {
-                    string b = webcontrol.Document.Body.InnerText;
-                    RemoteFileList = Strings.Split(b, "\n");
+                    RemoteFileList = Strings.Split(webcontrol.Document.Body.InnerText, "\n");
                     Label1.Text = QDV_Web_Installer.My.Resources.Resources.ConnectionDone;
                     CheckFilesToBeDownloaded();
                 }
@@ -189,7 +188,6 @@ namespace QDV_Web_Installer
                     catch (Exception ex)
                     {
                         ProjectData.SetProjectError(ex);
-                        var ExError = ex;
                         Label1.Text = QDV_Web_Installer.My.Resources.Resources.FailWhileClosing;
                         if (CounterFailure <= 5)
                         {
@@ -268,7 +266,6 @@ namespace QDV_Web_Installer
                         catch (Exception ex)
                         {
                             ProjectData.SetProjectError(ex);
-                            var ExError = ex;
                             Label1.Text = QDV_Web_Installer.My.Resources.Resources.CannotCreateTempDir;
                             if (CounterFailure <= 5)
                             {
@@ -307,7 +304,6 @@ namespace QDV_Web_Installer
                             catch (Exception ex)
                             {
                                 ProjectData.SetProjectError(ex);
-                                var ExError = ex;
                                 Label1.Text = QDV_Web_Installer.My.Resources.Resources.CannotCreatePage;
                                 if (CounterFailure <= 5)
                                 {
@@ -352,7 +348,6 @@ namespace QDV_Web_Installer
                             catch (Exception ex)
                             {
                                 ProjectData.SetProjectError(ex);
-                                var ExError = ex;
                                 Label1.Text = QDV_Web_Installer.My.Resources.Resources.CannotCreatePage;
                                 if (CounterFailure <= 5)
                                 {
