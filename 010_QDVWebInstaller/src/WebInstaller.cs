@@ -414,20 +414,16 @@ namespace QDV_Web_Installer
 
         public string GetTheWindowsDirectory()
         {
-            string GetTheWindowsDirectoryRet = default;
             string sWDir = Environment.SystemDirectory;
             for (int intI = Strings.Len(sWDir); intI >= 1; intI += -1)
             {
                 if (Operators.CompareString(Strings.Mid(sWDir, intI, 1), @"\", false) == 0)
                 {
-                    sWDir = Strings.Left(sWDir, intI);
-                    GetTheWindowsDirectoryRet = sWDir;
-                    return GetTheWindowsDirectoryRet;
+                    return Strings.Left(sWDir, intI);
                 }
             }
 
-            GetTheWindowsDirectoryRet = "";
-            return GetTheWindowsDirectoryRet;
+            return "";
         }
 
         [MethodImpl(MethodImplOptions.NoInlining | MethodImplOptions.NoOptimization)]
@@ -665,15 +661,13 @@ namespace QDV_Web_Installer
 
         private string GetFilePart(string SourceFile)
         {
-            string GetFilePartRet = default;
             string SFileReturn = SourceFile.Trim();
             if (Strings.InStrRev(SFileReturn, @"\") > 0)
             {
                 SFileReturn = Strings.Mid(SFileReturn, checked(Strings.InStrRev(SFileReturn, @"\") + 1)).Trim();
             }
 
-            GetFilePartRet = SFileReturn;
-            return GetFilePartRet;
+            return SFileReturn;
         }
 
         private void CheckFilesToBeDownloaded()
@@ -750,14 +744,11 @@ namespace QDV_Web_Installer
 
         private string GetChecksum(string FileName)
         {
-            string GetChecksumRet = default;
             using (var fs = File.OpenRead(FileName))
             {
                 var sha = new SHA1Managed();
-                GetChecksumRet = BitConverter.ToString(sha.ComputeHash(fs)).Replace("-", string.Empty);
+                return BitConverter.ToString(sha.ComputeHash(fs)).Replace("-", string.Empty);
             }
-
-            return GetChecksumRet;
         }
 
         private void AppendToDownload(int IndexInRemote)
@@ -938,7 +929,6 @@ namespace QDV_Web_Installer
         private bool ProceedWithNormalFile(string[] SplitTable, int Position)
         {
             // For snormal downloader
-            bool ProceedWithNormalFileRet;
             if (File.Exists(ApplicationTempPath + SplitTable[0] + ".tmp"))
             {
                 var fi = new System.IO.FileInfo(ApplicationTempPath + SplitTable[0] + ".tmp");
@@ -949,8 +939,7 @@ namespace QDV_Web_Installer
                     if (Operators.CompareString(Checksumreturn.Trim().ToUpper(), Checksum, false) != 0 | Operators.CompareString(Checksumreturn, "", false) == 0)
                     {
                         DownloadDocument(RootAddress, SplitTable[0].Trim() + ".htm");
-                        ProceedWithNormalFileRet = true;
-                        return ProceedWithNormalFileRet;
+                        return true;
                     }
                     else
                     {
@@ -963,24 +952,20 @@ namespace QDV_Web_Installer
                 else
                 {
                     DownloadDocument(RootAddress, SplitTable[0].Trim() + ".htm");
-                    ProceedWithNormalFileRet = true;
-                    return ProceedWithNormalFileRet;
+                    return true;
                 }
             }
             else
             {
                 DownloadDocument(RootAddress, SplitTable[0].Trim() + ".htm");
-                ProceedWithNormalFileRet = true;
-                return ProceedWithNormalFileRet;
+                return true;
             }
 
-            ProceedWithNormalFileRet = false;
-            return ProceedWithNormalFileRet;
+            return false;
         }
 
         private bool ProceedWithSplitFile(string[] SplitTable, int Position, int NumberOfChunks, string TheFileName)
         {
-            bool ProceedWithSplitFileRet;
             int I;
             int loopTo = checked(NumberOfChunks);
             for (I = 1; I <= loopTo; I++)
@@ -1009,21 +994,18 @@ namespace QDV_Web_Installer
                     TitleShouldBe = "Update_QDV7_File:" + SplitTable[1] + "_" + I;
                     TitleToDisplay = GetFilePart(SplitTable[1]);
                     DownloadDocument(RootAddress, SplitTable[0].Trim() + "_" + I + ".htm");
-                    ProceedWithSplitFileRet = true;
-                    return ProceedWithSplitFileRet;
+                    return true;
                 }
                 else
                 {
                     TitleShouldBe = "Update_QDV7_File:" + SplitTable[1] + "_" + I;
                     TitleToDisplay = GetFilePart(SplitTable[1]);
                     DownloadDocument(RootAddress, SplitTable[0].Trim() + "_" + I + ".htm");
-                    ProceedWithSplitFileRet = true;
-                    return ProceedWithSplitFileRet;
+                    return true;
                 }
             }
 
-            ProceedWithSplitFileRet = false;
-            return ProceedWithSplitFileRet;
+            return false;
         }
 
         private static TripleDES encAlg;
