@@ -248,11 +248,11 @@ namespace QDV_Web_Installer
                         MaxNumberOfChunks = 0;
                         string content = "";
                         MemoryStream strmDocument = (MemoryStream)webcontrol.DocumentStream;
-                        byte[] sb = new byte[checked((int)(strmDocument.Length - 1L) + 1)];
+                        byte[] sb = new byte[strmDocument.Length];
                         strmDocument.Read(sb, 0, (int)strmDocument.Length);
                         content = System.Text.Encoding.ASCII.GetString(sb);
                         content = Strings.Mid(content, checked(Strings.InStr(content, "<body>") + 8));
-                        content = Strings.Left(content, (int)unchecked(Strings.Len(content) - 33));
+                        content = Strings.Left(content, Strings.Len(content) - 33);
 
                         string folderRoot = "";
                         try
@@ -688,7 +688,7 @@ namespace QDV_Web_Installer
                 is64Bits = false;
             }
 
-            int loopTo = checked(global::Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(RemoteFileList.Length - 1));
+            int loopTo = RemoteFileList.Length - 1;
             for (int i = 0; i <= loopTo; i++)
             {
                 if (Operators.CompareString(RemoteFileList[i].Trim(), "", false) != 0)
@@ -763,8 +763,8 @@ namespace QDV_Web_Installer
             }
             else
             {
-                FilesToBeDownloaded = (string[])global::Microsoft.VisualBasic.CompilerServices.Utils.CopyArray((Array)FilesToBeDownloaded, new string[checked(checked(global::Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(FilesToBeDownloaded.Length) + 1))]);
-                FilesToBeDownloaded[checked(global::Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(FilesToBeDownloaded.Length - 1))] = RemoteFileList[IndexInRemote];
+                FilesToBeDownloaded = (string[])Utils.CopyArray(FilesToBeDownloaded, new string[FilesToBeDownloaded.Length + 1]);
+                FilesToBeDownloaded[FilesToBeDownloaded.Length - 1] = RemoteFileList[IndexInRemote];
             }
         }
 
@@ -780,7 +780,7 @@ namespace QDV_Web_Installer
             }
 
             int I;
-            int loopTo = checked(global::Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(FilesToBeDownloaded.Length - 1));
+            int loopTo = FilesToBeDownloaded.Length - 1;
             for (I = 0; I <= loopTo; I++)
             {
                 string[] splitRecord = Strings.Split(FilesToBeDownloaded[I], "|");
@@ -805,7 +805,7 @@ namespace QDV_Web_Installer
                         if (Conversions.ToInteger(splitRecord[3]) != 0)
                         {
                             DownloadingIndex = I;
-                            if (ProceedWithSplitFile(splitRecord, I, Conversions.ToInteger(splitRecord[3]), TempFullName) == true)
+                            if (ProceedWithSplitFile(splitRecord, I, Conversions.ToInteger(splitRecord[3]), TempFullName))
                                 return;
                         }
                         else
@@ -979,7 +979,7 @@ namespace QDV_Web_Installer
                     bool fileOKSize = false;
                     if (I < NumberOfChunks)
                     {
-                        if ((long)fi.Length == 512000L)
+                        if (fi.Length == 512000L)
                         {
                             fileOKSize = true;
                         }
@@ -1039,7 +1039,7 @@ namespace QDV_Web_Installer
             }
 
             var strm = new FileStream(destFile, global::System.IO.FileMode.Create);
-            strm.Write(bytec, 0, global::Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(bytec.Length));
+            strm.Write(bytec, 0, bytec.Length);
             strm.Close();
         }
 
