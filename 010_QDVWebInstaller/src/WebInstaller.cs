@@ -967,8 +967,7 @@ namespace QDV_Web_Installer
         private bool ProceedWithSplitFile(string[] SplitTable, int Position, int NumberOfChunks, string TheFileName)
         {
             int I;
-            int loopTo = checked(NumberOfChunks);
-            for (I = 1; I <= loopTo; I++)
+            for (I = 1; I <= NumberOfChunks; I++)
             {
                 Label1.Text = QDV_Web_Installer.My.Resources.Resources.DownloadingComponent + " " + TheFileName + " " + Strings.Format(I, "0") + "/" + Strings.Format(NumberOfChunks, "0");
                 MaxNumberOfChunks = NumberOfChunks;
@@ -1058,21 +1057,18 @@ namespace QDV_Web_Installer
             FileStream fsTempInput;
             int bufferSize = 1;
             byte[] buffer = new byte[checked(bufferSize + 1)];
+            for (int k = 1; k <= pieces; k++)
             {
-                int loopTo = pieces;
-                for (int k = 1; k <= loopTo; k++)
+                fsTempInput = new FileStream(RootSourceFiles + "_" + k + ".chunk", FileMode.Open);
+                do
                 {
-                    fsTempInput = new FileStream(RootSourceFiles + "_" + k + ".chunk", FileMode.Open);
-                    do
-                    {
-                        // Read a chunk of bytes from the input file
-                        numBytesRead = fsTempInput.Read(buffer, 0, bufferSize);
-                        // Write the chunk to the output file
-                        fsOutput.Write(buffer, 0, numBytesRead);
-                    }
-                    while (numBytesRead > 0);
-                    fsTempInput.Close();
+                    // Read a chunk of bytes from the input file
+                    numBytesRead = fsTempInput.Read(buffer, 0, bufferSize);
+                    // Write the chunk to the output file
+                    fsOutput.Write(buffer, 0, numBytesRead);
                 }
+                while (numBytesRead > 0);
+                fsTempInput.Close();
             }
 
             fsOutput.Close();
