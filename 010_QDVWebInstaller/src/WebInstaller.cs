@@ -71,15 +71,15 @@ namespace QDV_Web_Installer
         }
 
         private bool MustCancel;
-        private global::System.String[] FilesToBeDownloaded;
-        private global::System.String TitleShouldBe;
-        private global::System.String[] RemoteFileList;
-        private global::System.String ApplicationInstallPath;
-        private global::System.String ApplicationTempPath;
+        private string[] FilesToBeDownloaded;
+        private string TitleShouldBe;
+        private string[] RemoteFileList;
+        private string ApplicationInstallPath;
+        private string ApplicationTempPath;
         private bool ProcessingEnd;
-        private global::System.Int32 DownloadingIndex;
-        private global::System.Int32 ChunkNumberIndex;
-        private global::System.Int32 MaxNumberOfChunks;
+        private int DownloadingIndex;
+        private int ChunkNumberIndex;
+        private int MaxNumberOfChunks;
         private string RootAddress, InstallWhere, InstallWhat, OfficialOrBeta, QDVorPromoPlus;
         private string TitleToDisplay;
         private int CounterFailure;
@@ -94,7 +94,7 @@ namespace QDV_Web_Installer
             FilesToBeDownloaded = null;
             TitleShouldBe = "";
             ApplicationInstallPath = "";
-            ApplicationTempPath = global::System.IO.Path.GetTempPath() + "QDVWebInstallerTemp\\";
+            ApplicationTempPath = Path.GetTempPath() + "QDVWebInstallerTemp\\";
             ProcessingEnd = false;
             DownloadingIndex = 0;
             ChunkNumberIndex = 0;
@@ -647,13 +647,13 @@ namespace QDV_Web_Installer
             {
                 PictureBox1.Visible = true;
                 PictureBox2.Visible = false;
-                ApplicationTempPath = global::System.IO.Path.GetTempPath() + "QDVWebInstallerTemp\\";
+                ApplicationTempPath = Path.GetTempPath() + "QDVWebInstallerTemp\\";
             }
             else
             {
                 PictureBox2.Visible = true;
                 PictureBox1.Visible = false;
-                ApplicationTempPath = global::System.IO.Path.GetTempPath() + "ProMoPlusWebInstallerTemp\\";
+                ApplicationTempPath = Path.GetTempPath() + "ProMoPlusWebInstallerTemp\\";
             }
 
             Timer1.Enabled = true;
@@ -932,7 +932,7 @@ namespace QDV_Web_Installer
             if (File.Exists(ApplicationTempPath + SplitTable[0] + ".tmp"))
             {
                 var fi = new System.IO.FileInfo(ApplicationTempPath + SplitTable[0] + ".tmp");
-                if (fi.Length == global::Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(SplitTable[3]))
+                if (fi.Length == Conversions.ToInteger(SplitTable[3]))
                 {
                     string Checksum = SplitTable[2].Trim().ToUpper();
                     string Checksumreturn = GetChecksum(ApplicationTempPath + SplitTable[0] + ".tmp");
@@ -1037,7 +1037,7 @@ namespace QDV_Web_Installer
                 File.Delete(destFile);
             }
 
-            var strm = new FileStream(destFile, global::System.IO.FileMode.Create);
+            var strm = new FileStream(destFile, FileMode.Create);
             strm.Write(bytec, 0, bytec.Length);
             strm.Close();
         }
