@@ -248,9 +248,9 @@ namespace QDV_Web_Installer
                         MaxNumberOfChunks = 0;
                         string content = "";
                         MemoryStream strmDocument = (MemoryStream)webcontrol.DocumentStream;
-                        byte[] sb = new byte[strmDocument.Length];
-                        strmDocument.Read(sb, 0, (int)strmDocument.Length);
-                        content = System.Text.Encoding.ASCII.GetString(sb);
+                        byte[] documentBytes = new byte[strmDocument.Length];
+                        strmDocument.Read(documentBytes, 0, (int)strmDocument.Length);
+                        content = System.Text.Encoding.ASCII.GetString(documentBytes);
                         content = Strings.Mid(content, checked(Strings.InStr(content, "<body>") + 8));
                         content = Strings.Left(content, Strings.Len(content) - 33);
 
