@@ -67,7 +67,7 @@ Partial Public Class frmSources
         Me.btnClose.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.btnClose.Location = New System.Drawing.Point(1040, 810)
         Me.btnClose.Name = "btnClose"
-        Me.btnClose.Size = New System.Drawing.Size(124, CompensationTagRow)
+        Me.btnClose.Size = New System.Drawing.Size(124, 26)
         Me.btnClose.TabIndex = 1
         Me.btnClose.Text = "Fermer"
         Me.btnClose.UseVisualStyleBackColor = True
@@ -77,7 +77,7 @@ Partial Public Class frmSources
         Me.btnLoad.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.btnLoad.Location = New System.Drawing.Point(873, 810)
         Me.btnLoad.Name = "btnLoad"
-        Me.btnLoad.Size = New System.Drawing.Size(102, CompensationTagRow)
+        Me.btnLoad.Size = New System.Drawing.Size(102, 26)
         Me.btnLoad.TabIndex = 9
         Me.btnLoad.Text = "Lire"
         Me.btnLoad.UseVisualStyleBackColor = True
@@ -87,7 +87,7 @@ Partial Public Class frmSources
         Me.btnSave.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.btnSave.Location = New System.Drawing.Point(765, 810)
         Me.btnSave.Name = "btnSave"
-        Me.btnSave.Size = New System.Drawing.Size(102, CompensationTagRow)
+        Me.btnSave.Size = New System.Drawing.Size(102, 26)
         Me.btnSave.TabIndex = 8
         Me.btnSave.Text = "Enregistrer"
         Me.btnSave.UseVisualStyleBackColor = True
@@ -270,7 +270,7 @@ Partial Public Class frmSources
         Me.btnRun.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.btnRun.Location = New System.Drawing.Point(315, 810)
         Me.btnRun.Name = "btnRun"
-        Me.btnRun.Size = New System.Drawing.Size(172, CompensationTagRow)
+        Me.btnRun.Size = New System.Drawing.Size(172, 26)
         Me.btnRun.TabIndex = 86
         Me.btnRun.Text = "Générer fichier"
         Me.btnRun.UseVisualStyleBackColor = True
@@ -356,7 +356,7 @@ Partial Public Class frmSources
         Me.chkEdit.ForeColor = System.Drawing.Color.Red
         Me.chkEdit.Location = New System.Drawing.Point(1098, 232)
         Me.chkEdit.Name = "chkEdit"
-        Me.chkEdit.Size = New System.Drawing.Size(62, MinutesComboRow)
+        Me.chkEdit.Size = New System.Drawing.Size(62, 17)
         Me.chkEdit.TabIndex = 91
         Me.chkEdit.Text = "Edition"
         Me.chkEdit.UseVisualStyleBackColor = False
@@ -366,7 +366,7 @@ Partial Public Class frmSources
         Me.btnOpen.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Left), System.Windows.Forms.AnchorStyles)
         Me.btnOpen.Location = New System.Drawing.Point(40, 810)
         Me.btnOpen.Name = "btnOpen"
-        Me.btnOpen.Size = New System.Drawing.Size(102, CompensationTagRow)
+        Me.btnOpen.Size = New System.Drawing.Size(102, 26)
         Me.btnOpen.TabIndex = 92
         Me.btnOpen.Text = "Ouvrir fichier"
         Me.btnOpen.UseVisualStyleBackColor = True
@@ -395,7 +395,7 @@ Partial Public Class frmSources
         Me.CheckBox2.ForeColor = System.Drawing.Color.Brown
         Me.CheckBox2.Location = New System.Drawing.Point(774, 230)
         Me.CheckBox2.Name = "CheckBox2"
-        Me.CheckBox2.Size = New System.Drawing.Size(128, MinutesComboRow)
+        Me.CheckBox2.Size = New System.Drawing.Size(128, 17)
         Me.CheckBox2.TabIndex = 94
         Me.CheckBox2.Text = "Description"
         Me.CheckBox2.UseVisualStyleBackColor = False
@@ -416,7 +416,7 @@ Partial Public Class frmSources
         Me.rbtEnvironnement.AutoSize = True
         Me.rbtEnvironnement.Location = New System.Drawing.Point(30, 15)
         Me.rbtEnvironnement.Name = "rbtEnvironnement"
-        Me.rbtEnvironnement.Size = New System.Drawing.Size(121, MinutesComboRow)
+        Me.rbtEnvironnement.Size = New System.Drawing.Size(121, 17)
         Me.rbtEnvironnement.TabIndex = 99
         Me.rbtEnvironnement.Text = "dans environnement"
         Me.rbtEnvironnement.UseVisualStyleBackColor = True
@@ -427,7 +427,7 @@ Partial Public Class frmSources
         Me.rbtMinutes.Checked = True
         Me.rbtMinutes.Location = New System.Drawing.Point(30, 0)
         Me.rbtMinutes.Name = "rbtMinutes"
-        Me.rbtMinutes.Size = New System.Drawing.Size(87, MinutesComboRow)
+        Me.rbtMinutes.Size = New System.Drawing.Size(87, 17)
         Me.rbtMinutes.TabIndex = 98
         Me.rbtMinutes.TabStop = True
         Me.rbtMinutes.Text = "dans minutes"
@@ -467,7 +467,7 @@ Partial Public Class frmSources
         Me.lblApropos.ImageAlign = System.Drawing.ContentAlignment.TopCenter
         Me.lblApropos.ImeMode = System.Windows.Forms.ImeMode.NoControl
         Me.lblApropos.Location = New System.Drawing.Point(52, 685)
-        Me.lblApropos.MaximumSize = New System.Drawing.Size(MaxRow, 200)
+        Me.lblApropos.MaximumSize = New System.Drawing.Size(550, 200)
         Me.lblApropos.Name = "lblApropos"
         Me.lblApropos.Size = New System.Drawing.Size(542, 93)
         Me.lblApropos.TabIndex = 99
