@@ -178,7 +178,7 @@ Partial Public Class frmSources
             Dim ctrlFmt As IControlFormat = shape.ControlFormat
 
             Dim combo As Integer = 0
-            Dim indexEnteredValue As Integer = WorkbookView2.ActiveWorksheet.Range.Cells("D" + (5 + i).ToString()).Value
+            Dim indexEnteredValue As Integer = WorkbookView2.ActiveWorksheet.Range.Cells("D" + (WBScomboRow + i).ToString()).Value
 
             If CheckBox2.Checked Then
                 ' idx is SourceFields.Count here, left over from the loop above. With 3 columns
@@ -188,7 +188,7 @@ Partial Public Class frmSources
             Else
                 ctrlFmt.ListFillRange = ("B") + ((50).ToString) + (":B") + ((parametersRow + idx).ToString)
             End If
-            ctrlFmt.LinkedCell = "D" + (5 + i).ToString()
+            ctrlFmt.LinkedCell = "D" + (WBScomboRow + i).ToString()
             ctrlFmt.DropDownLines = 10
             Select Case i
                 Case 0
@@ -239,7 +239,7 @@ Partial Public Class frmSources
 
 
             Dim combo As Integer = 0
-            Dim indexEnteredValue As Integer = WorkbookView2.ActiveWorksheet.Range.Cells("D" + (17 + j).ToString()).Value
+            Dim indexEnteredValue As Integer = WorkbookView2.ActiveWorksheet.Range.Cells("D" + (MinutesComboRow + j).ToString()).Value
 
             ' CheckBox2 shows display names instead of mnemonics. Both columns are written from
             ' the same index, so a stored linked index selects the same field either way.
@@ -252,7 +252,7 @@ Partial Public Class frmSources
             Else
                 ctrlFmt.ListFillRange = ("C") + ((50).ToString) + (":C") + ((parametersRow + idx).ToString)
             End If
-            ctrlFmt.LinkedCell = "D" + (17 + j).ToString()
+            ctrlFmt.LinkedCell = "D" + (MinutesComboRow + j).ToString()
             ctrlFmt.DropDownLines = 10
             Select Case j
                 Case 0

@@ -494,7 +494,7 @@ Partial Public Class frmSources
       WorkbookView2.ActiveWorksheet.Range.Cells("E" & (parametersRow + count).ToString()).Formula = "ENDEND"
       ' Row 52 of column A stores the CheckBox1 state; row 51 of column A holds the "Parameters"
       ' marker that btnLoad_Click checks.
-      WorkbookView2.ActiveWorksheet.Range.Cells("A" & (51 + 1).ToString()).Formula = If(CheckBox1.Checked, "Checked", "NoChecked")
+      WorkbookView2.ActiveWorksheet.Range.Cells("A" & (parametersRow + 1).ToString()).Formula = If(CheckBox1.Checked, "Checked", "NoChecked")
     Finally
       WorkbookView2.ReleaseLock()
     End Try
