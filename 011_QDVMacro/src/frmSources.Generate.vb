@@ -330,18 +330,17 @@ Partial Public Class frmSources
                 saveDialogueBox.FileName = SaveWorkbookName
                 Dim dr As Integer
                 dr = saveDialogueBox.ShowDialog()
-                ' 1 is DialogResult.OK.
-                If dr = 1 Then
+                If dr = DialogResult.OK Then
                     WorkbookView1.GetLock()
                     Try
                         WorkbookView1.ActiveWorkbook.SaveAs(saveDialogueBox.FileName, FileFormat.OpenXMLWorkbook)
                     Finally
                         WorkbookView1.ReleaseLock()
                     End Try
-                    Dim MsgMsRssLoad As Integer = MessageBox.Show("Le fichier " & saveDialogueBox.FileName & " a été enregistré correctement" & vbCrLf & "Voulez vous l'ouvrir ?", "Question", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
-                    ' 6 is DialogResult.Yes. The saved file is opened in a visible Excel instance,
+                    Dim OpenAnswer As Integer = MessageBox.Show("Le fichier " & saveDialogueBox.FileName & " a été enregistré correctement" & vbCrLf & "Voulez vous l'ouvrir ?", "Question", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
+                    ' On Yes, the saved file is opened in a visible Excel instance,
                     ' and that instance is quit if opening fails.
-                    If MsgMsRssLoad = 6 Then
+                    If OpenAnswer = DialogResult.Yes Then
                         Dim ExcelSim = New Microsoft.Office.Interop.Excel.Application
                         Try
                             ExcelSim.Visible = 1
@@ -379,7 +378,7 @@ Partial Public Class frmSources
                 saveDialogueBox.FileName = SaveWorkbookName
                 Dim dr As Integer
                 dr = saveDialogueBox.ShowDialog()
-                If dr = 1 Then
+                If dr = DialogResult.OK Then
                     WorkbookView1.GetLock()
                     Try
                         WorkbookView1.ActiveWorkbook.SaveAs(saveDialogueBox.FileName, FileFormat.OpenXMLWorkbook)
