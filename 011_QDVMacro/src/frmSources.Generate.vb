@@ -66,7 +66,7 @@ Partial Public Class frmSources
                         ' stay contiguous.
                         If IsAtask = True Then
                             posit = posit + 1
-                            Dim NameSheet As String = Verified(Task.GetFieldValue(Me("B", WBSItemVal)), 0)
+                            Dim NameSheet As String = Verified(Task.GetFieldValue(Me("B", WBSItemVal)), Formate.Textesimple)
                             WorkbookView1.ActiveWorkbook.Worksheets(SheetName).CopyAfter(WorkbookView1.ActiveWorkbook.Worksheets(posImportSheet + posit))
                             Dim exciste As Boolean = False
                             ' Removes the characters a sheet name cannot hold (\ * / : ? [ ]) and
@@ -89,16 +89,16 @@ Partial Public Class frmSources
                             CurrentSheet.Name = If(exciste = True, Strings.Left(sheetClean, 29 - Len(posit.ToString)) & "(" & posit.ToString & ")", sheetClean)
 
                             If WBSItem <> "" Then WorkbookView1.ActiveWorkbook.Worksheets(posImportSheet + 1 + posit).Cells(WBSItem).Value = NameSheet
-                            If WBSDescription <> "" Then WorkbookView1.ActiveWorkbook.Worksheets(posImportSheet + 1 + posit).Cells(WBSDescription).Value = Verified(Task.GetFieldValue(Me("B", WBSDescriptionVal)).Replace(vbCrLf, " "), 0)
+                            If WBSDescription <> "" Then WorkbookView1.ActiveWorkbook.Worksheets(posImportSheet + 1 + posit).Cells(WBSDescription).Value = Verified(Task.GetFieldValue(Me("B", WBSDescriptionVal)).Replace(vbCrLf, " "), Formate.Textesimple)
                             ' When no quantity cell is mapped, WBS_Quantity is used. This value is
                             ' also the divisor for by-total tasks further down.
-                            Dim Quantity As Double = If(WBSQuantity <> "", Verified(Task.GetFieldValue(Me("B", WBSQuantityVal)), 1), Verified(Task.GetFieldValue("WBS_Quantity"), 1))
+                            Dim Quantity As Double = If(WBSQuantity <> "", Verified(Task.GetFieldValue(Me("B", WBSQuantityVal)), Formate.DeuxZero), Verified(Task.GetFieldValue("WBS_Quantity"), Formate.DeuxZero))
                             If WBSQuantity <> "" Then WorkbookView1.ActiveWorkbook.Worksheets(posImportSheet + 1 + posit).Cells(WBSQuantity).Value = Quantity
-                            If WBSUnity <> "" Then WorkbookView1.ActiveWorkbook.Worksheets(posImportSheet + 1 + posit).Cells(WBSUnity).Value = Verified(Task.GetFieldValue(Me("B", WBSUnityVal)), 0)
-                            If Donnee1Cell <> "" Then WorkbookView1.ActiveWorkbook.Worksheets(posImportSheet + 1 + posit).Cells(Donnee1Cell).Value = Verified(Task.GetFieldValue(Me("B", Donnee1Val)), 0)
-                            If Donnee2Cell <> "" Then WorkbookView1.ActiveWorkbook.Worksheets(posImportSheet + 1 + posit).Cells(Donnee2Cell).Value = Verified(Task.GetFieldValue(Me("B", Donnee2Val)), 0)
-                            If Donnee3Cell <> "" Then WorkbookView1.ActiveWorkbook.Worksheets(posImportSheet + 1 + posit).Cells(Donnee3Cell).Value = Verified(Task.GetFieldValue(Me("B", Donnee3Val)), 0)
-                            If Donnee4Cell <> "" Then WorkbookView1.ActiveWorkbook.Worksheets(posImportSheet + 1 + posit).Cells(Donnee4Cell).Value = Verified(Task.GetFieldValue(Me("B", Donnee4Val)), 0)
+                            If WBSUnity <> "" Then WorkbookView1.ActiveWorkbook.Worksheets(posImportSheet + 1 + posit).Cells(WBSUnity).Value = Verified(Task.GetFieldValue(Me("B", WBSUnityVal)), Formate.Textesimple)
+                            If Donnee1Cell <> "" Then WorkbookView1.ActiveWorkbook.Worksheets(posImportSheet + 1 + posit).Cells(Donnee1Cell).Value = Verified(Task.GetFieldValue(Me("B", Donnee1Val)), Formate.Textesimple)
+                            If Donnee2Cell <> "" Then WorkbookView1.ActiveWorkbook.Worksheets(posImportSheet + 1 + posit).Cells(Donnee2Cell).Value = Verified(Task.GetFieldValue(Me("B", Donnee2Val)), Formate.Textesimple)
+                            If Donnee3Cell <> "" Then WorkbookView1.ActiveWorkbook.Worksheets(posImportSheet + 1 + posit).Cells(Donnee3Cell).Value = Verified(Task.GetFieldValue(Me("B", Donnee3Val)), Formate.Textesimple)
+                            If Donnee4Cell <> "" Then WorkbookView1.ActiveWorkbook.Worksheets(posImportSheet + 1 + posit).Cells(Donnee4Cell).Value = Verified(Task.GetFieldValue(Me("B", Donnee4Val)), Formate.Textesimple)
                             Dim TotalPV As Double = If(WBSPV <> "", Task.GetFieldValue(Me("B", WBSPVVal)), Task.GetFieldValue("WBS_SellingPriceBeforeCoeffPerUnit"))
                             Dim TotalTask As Double = Task.GetFieldValue("LineSellingTotalPrice")
                             ' With CheckBox1 checked, every row target is scaled by TotalPV /

@@ -41,7 +41,7 @@ Partial Public Class frmSources
 
 
             ' NOMBRE 
-            If Format = 1 Then
+            If Format = Formate.DeuxZero Then
                 ' Val reads the leading number with "." as decimal separator and gives 0 for
                 ' non-numeric text. "12.5" gives 12.50, and the output separator follows the
                 ' current culture.
@@ -49,7 +49,7 @@ Partial Public Class frmSources
                 Texte = String.Format("{0:F2}", valeur)
             End If
 
-            If Format = 2 Then
+            If Format = Formate.TroisZero Then
                 Dim valeur = Val(Texte)
                 Texte = String.Format("{0:F3}", valeur)
             End If
@@ -57,12 +57,12 @@ Partial Public Class frmSources
 
             ' EXCEL
 
-            If Format = 3 Then
+            If Format = Formate.Monnaie Then
                 Dim valeur = Val(Texte)
                 Texte = String.Format("{0:#,## €}", valeur)
             End If
 
-            If Format = 4 Then
+            If Format = Formate.Pourcent Then
                 ' The input is a percentage figure, not a fraction: "25" becomes 0.25 and shows as
                 ' 25.00 %.
                 Dim valeur As Double = Val(Texte) / 100
