@@ -239,27 +239,26 @@ Partial Public Class frmSources
 
     ''' <summary>
     ''' Sums the calculated unit selling price of every field in SetOfField whose kind, passed
-    ''' through ReturnTag, equals Mycol, for minute row x. For example, two matching fields at 10
+    ''' through ReturnTag, equals Mycol, for minute row Row. For example, two matching fields at 10
     ''' and 2.5 give 12.5; no match gives 0.
     ''' </summary>
-    Public Function SellingPrice(ByVal Mycol As Integer, ByVal hexID As Qdv.UserApi.ITask, ByVal x As String) As Double
-        Dim col As Integer = Mycol
+    Public Function SellingPrice(ByVal Mycol As Integer, ByVal Task As Qdv.UserApi.ITask, ByVal Row As String) As Double
         Dim TempColk As Integer
-        Dim Coord As Double
+        Dim PriceSum As Double
         Dim PrixParKind As Double
 
         For Each Kind In SetOfField
 
-            ' x is converted with CInt, so it must hold a whole row number.
-            TempColk = ReturnTag(hexID.Minute.GetFieldValue(CInt(x), Kind.ToString & "_KindID"))
+            ' Row is converted with CInt, so it must hold a whole row number.
+            TempColk = ReturnTag(Task.Minute.GetFieldValue(CInt(Row), Kind.ToString & "_KindID"))
 
-            If col = TempColk Then
-                PrixParKind = hexID.Minute.GetFieldValue(CInt(x), Kind.ToString & "_CalculatedSellingPricePerUnit")
-                Coord += Val(PrixParKind)
+            If Mycol = TempColk Then
+                PrixParKind = Task.Minute.GetFieldValue(CInt(Row), Kind.ToString & "_CalculatedSellingPricePerUnit")
+                PriceSum += Val(PrixParKind)
             End If
         Next
         'L'utilisation de Val enlève l'erreur de casting mais implique d'autres erreurs ex:"1e-05"
-        SellingPrice = Coord
+        SellingPrice = PriceSum
     End Function
 
 #End Region
