@@ -46,7 +46,7 @@ Partial Public Class frmSources
                 ' are current.
                 es.CurrentVersion.ComputeAll(False, False)
                 Dim SheetPath As String = ""
-                Dim ColPath As List(Of ITask) = WBS.GetTasksForScope("", True)
+                Dim Tasks As List(Of ITask) = WBS.GetTasksForScope("", True)
                 Dim posit As Integer = 0
                 ' This is the template's index minus one. The first copy goes right after the
                 ' template, and each later copy goes after the previous one, so the nth copy sits
@@ -54,7 +54,7 @@ Partial Public Class frmSources
                 ' 3 and copy 2 at 4.
                 Dim posImportSheet = WorkbookView1.ActiveWorkbook.Worksheets(SheetName).Index - 1
 
-                For Each Task As ITask In ColPath
+                For Each Task As ITask In Tasks
                     Dim Depth As Integer = Task.DepthLevel
                     Dim IsAtask As Boolean = Task.GetFieldValue("WBS_IsATask")
                     Dim IsOptional As Integer = Task.GetFieldValue("WBS_IsOptional")
@@ -252,7 +252,7 @@ Partial Public Class frmSources
                                     CurrentSheet.Cells("A" & NumRowA).EntireRow.Insert()
                                     CurrentSheet.Cells("A" & NumRowB).EntireRow.Copy(CurrentSheet.Cells("A" & NumRowA), PasteType.All, PasteOperation.None, False, False)
 
-                                    Dim FClegue As String = CurrentSheet.Cells(ColTotal & NumRowA).Formula
+                                    Dim TotalFormula As String = CurrentSheet.Cells(ColTotal & NumRowA).Formula
 
                                     ' The total formula is swapped for a SUM over the rows written
                                     ' so far, read once, and then restored. With DuplicateRow 10
@@ -260,7 +260,7 @@ Partial Public Class frmSources
                                     CurrentSheet.Cells(ColTotal & NumRowA).Formula = "=SUM(" & ColTotal & DuplicateRow & ":" & ColTotal & CStr(CDbl(NumRowA) - 1) & ")"
 
                                     Dim TotCalcule As Double = CurrentSheet.Cells(ColTotal & NumRowA).Value
-                                    CurrentSheet.Cells(ColTotal & NumRowA).Formula = FClegue
+                                    CurrentSheet.Cells(ColTotal & NumRowA).Formula = TotalFormula
                                     ' The gap only counts when the totals were scaled. A gap above
                                     ' 0.005 is goal-seeked onto the balancing row, and the whole
                                     ' row turns red.
