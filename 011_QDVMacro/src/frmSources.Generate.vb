@@ -228,7 +228,7 @@ Partial Public Class frmSources
                                     ' positive quantity, colours that cell red and adds the row to
                                     ' the report.
                                     If Math.Abs(GoalSeekCash - TargetGoal1.Value) > 0.01 Or (CashRange.Value < 0 And ColQty > 0) Then
-                                        Dim Ic = CashRange.Interior : Ic.Color = Colors.Red
+                                        CashRange.Interior.Color = Colors.Red
                                         ErrorGoal = ErrorGoal & CurrentSheet.Name & " - | Ligne " & NumRowA & " ; " & vbCrLf
                                     End If
                                 End If
@@ -274,7 +274,7 @@ Partial Public Class frmSources
                                         ' local one belongs to the row block above.
                                         Dim CashRange As IRange = CurrentSheet.Cells(Coldecomp(IdxColdecomp) & NumRowA)
                                         Dim GoalSeek1 As Boolean = TargetGoal1.GoalSeek(ForcePV - TotCalcule, CashRange)
-                                        Dim Ic = CurrentSheet.Cells("A" & NumRowA).EntireRow.Interior : Ic.Color = Colors.Red
+                                        CurrentSheet.Cells("A" & NumRowA).EntireRow.Interior.Color = Colors.Red
                                     End If
 
                                 End If

@@ -188,8 +188,7 @@ Partial Public Class frmSources
     ' Adding to this collection selects the row in ListView1, which brings the visible selection
     ' in line with MyTaskList.
     mySelsctedIndices = New ListView.SelectedIndexCollection(ListView1)
-    For Each _MyIndex As Integer In MyTaskList.Keys
-      MyIndex = _MyIndex
+    For Each MyIndex In MyTaskList.Keys
       mySelsctedIndices.Add(MyIndex)
     Next
   End Sub
