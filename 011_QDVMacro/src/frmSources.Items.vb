@@ -515,12 +515,12 @@ Partial Public Class frmSources
         ListView1.Items.Clear()
         Dim i As Integer = SelectedComboList
 
-        For Each ListView As ListViewItem In MyFirstListView.Items
-            If ListView.Tag = i Then
+        For Each Item As ListViewItem In MyFirstListView.Items
+            If Item.Tag = i Then
                 Dim CurItem As New ListViewItem
                 Dim CurItemSub As New ListViewItem.ListViewSubItem
-                CurItem.Text = ListView.Text
-                CurItemSub.Text = ListView.SubItems(1).Text
+                CurItem.Text = Item.Text
+                CurItemSub.Text = Item.SubItems(1).Text
                 CurItem.SubItems.AddRange(New ListViewItem.ListViewSubItem() {CurItemSub})
                 ListView1.Items.Add(CurItem)
             End If
@@ -532,13 +532,13 @@ Partial Public Class frmSources
     ''' </summary>
     Public Sub TagModified(ByVal liste As Integer)
         If ListView1.SelectedItems.Count > 0 Then
-            For Each ListView As ListViewItem In ListView1.SelectedItems
-                For Each pLView As ListViewItem In MyFirstListView.Items
+            For Each SelectedItem As ListViewItem In ListView1.SelectedItems
+                For Each MasterItem As ListViewItem In MyFirstListView.Items
                     ' ListView1 holds copies, so the original is found by matching both texts.
                     ' Only the first match changes, which matters only for duplicate placeholder
                     ' lines.
-                    If pLView.Text = ListView.Text AndAlso pLView.SubItems(1).Text = ListView.SubItems(1).Text Then
-                        pLView.Tag = liste
+                    If MasterItem.Text = SelectedItem.Text AndAlso MasterItem.SubItems(1).Text = SelectedItem.SubItems(1).Text Then
+                        MasterItem.Tag = liste
                         Exit For
                     End If
                 Next
