@@ -60,18 +60,18 @@ Partial Public Class frmSources
         ComboBox1.SelectedIndex = 0
         ' Every item starts with the category read right after the first combo entry is selected.
         ' The whole list is therefore visible at first.
-        Dim iii As Integer = SelectedComboList
+        Dim Category As Integer = SelectedComboList
         RemplirIdItemByMinute()
         RemplirIdItemByOverhead()
-        For Each items As String In MinuteIDItem
+        For Each Entry As String In MinuteIDItem
             Dim str(1) As String
             ' Entries are built as "kind|name", so str(1) always exists. Anything after a further
             ' "|" in a name is dropped.
-            str = items.ToString.Split("|")
+            str = Entry.Split("|")
             Dim CurItem As New ListViewItem
             Dim CurItemSub As New ListViewItem.ListViewSubItem
             CurItem.Text = str(0)
-            CurItem.Tag = iii
+            CurItem.Tag = Category
             CurItemSub.Text = str(1)
             CurItem.SubItems.AddRange(New ListViewItem.ListViewSubItem() {CurItemSub})
             MyFirstListView.Items.Add(CurItem)
@@ -404,16 +404,16 @@ Partial Public Class frmSources
             ComboBox1.SelectedIndex = 0
             Isloading = False
 
-            Dim iii As Integer = SelectedComboList
+            Dim Category As Integer = SelectedComboList
             MyFirstListView.Clear()
             RemplirIdItemByMinute()
-            For Each items As String In MinuteIDItem
+            For Each Entry As String In MinuteIDItem
                 Dim str(1) As String
-                str = items.ToString.Split("|")
+                str = Entry.Split("|")
                 Dim CurItem As New ListViewItem
                 Dim CurItemSub As New ListViewItem.ListViewSubItem
                 CurItem.Text = str(0)
-                CurItem.Tag = iii
+                CurItem.Tag = Category
                 CurItemSub.Text = str(1)
                 CurItem.SubItems.AddRange(New ListViewItem.ListViewSubItem() {CurItemSub})
                 MyFirstListView.Items.Add(CurItem)
@@ -428,16 +428,16 @@ Partial Public Class frmSources
             Isloading = True
             ComboBox1.SelectedIndex = 0
             Isloading = False
-            Dim iii As Integer = SelectedComboList
+            Dim Category As Integer = SelectedComboList
             MyFirstListView.Clear()
             RemplirIdItemByOverhead()
-            For Each items As String In OverheadIDItem
+            For Each Entry As String In OverheadIDItem
                 Dim str(1) As String
-                str = items.ToString.Split("|")
+                str = Entry.Split("|")
                 Dim CurItem As New ListViewItem
                 Dim CurItemSub As New ListViewItem.ListViewSubItem
                 CurItem.Text = str(0)
-                CurItem.Tag = iii
+                CurItem.Tag = Category
                 CurItemSub.Text = str(1)
                 CurItem.SubItems.AddRange(New ListViewItem.ListViewSubItem() {CurItemSub})
                 MyFirstListView.Items.Add(CurItem)
