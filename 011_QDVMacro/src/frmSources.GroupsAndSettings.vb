@@ -72,7 +72,7 @@ Partial Public Class frmSources
         ' cells, so goal seek can move one of those cells until it reaches the detail total.
         Worksheet.Cells(ColTotal & Row1Group).Formula = StoreTotalCellFormula
         Dim Pos As Integer = Ratio.FindIndex(Function(p) p >= 1) 'Find first index with value >=1
-        Dim errgg As Boolean
+        Dim GoalFound As Boolean
         If Pos > 0 Then 'Strictement positif dans le cas où toutes les autres colonnes seraient négatives
             Dim PosCell As Integer = 0
             Dim CelltoGoal As IRange
@@ -88,8 +88,8 @@ Partial Public Class frmSources
             CelltoGoal = If(Coldecomp(PosCell) <> "", Worksheet.Cells(Coldecomp(PosCell) & Row1Group), 0)
 
             ' GoalSeek changes CelltoGoal until the total cell equals Total, and its result is
-            ' kept in errgg.
-            errgg = TotalRangeCell.GoalSeek(Total, CelltoGoal)
+            ' kept in GoalFound.
+            GoalFound = TotalRangeCell.GoalSeek(Total, CelltoGoal)
 
             ' A negative result is not kept: the main column gets back its summed value and the
             ' search runs again on the column found at Pos.
@@ -102,7 +102,7 @@ Partial Public Class frmSources
                 CelltoGoal = Worksheet.Cells(Coldecomp(Pos) & Row1Group)
 
                 'Changement de colonne de décomposition
-                errgg = TotalRangeCell.GoalSeek(Total, CelltoGoal)
+                GoalFound = TotalRangeCell.GoalSeek(Total, CelltoGoal)
             End If
 
             ' A total more than 0.01 away from the target, or a negative cell, counts as a

@@ -35,7 +35,7 @@ Partial Public Class frmSources
     Dim Name As String
     Dim Depth As Integer
     Dim spaceText As String
-    Dim Solved As String
+    Dim ItemNumber As String
     Dim IsTask As Boolean
 
     Dim lvi1 As ListViewItem
@@ -59,7 +59,7 @@ Partial Public Class frmSources
       For Each mTask As ITask In WBSDir
         Depth = mTask.DepthLevel
         spaceText = Space((Depth - 1) * 4)
-        Solved = CStr(mTask.GetFieldValue("WBS_Item"))
+        ItemNumber = CStr(mTask.GetFieldValue("WBS_Item"))
         Name = CStr(mTask.GetFieldValue("WBS_Description"))
         Hexa = CStr(mTask.GetFieldValue("WBS_HexIndex"))
         IsTask = CBool(mTask.GetFieldValue("WBS_IsATask"))
@@ -67,7 +67,7 @@ Partial Public Class frmSources
         lvi2 = New ListViewItem.ListViewSubItem()
         lvi3 = New ListViewItem.ListViewSubItem()
         ' An empty item number is shown as "-" and a description of "0" as empty.
-        lvi1.Text = If(Solved = "", "-", Solved)
+        lvi1.Text = If(ItemNumber = "", "-", ItemNumber)
         If Not IsTask Then
           lvi1.Font = New Font(ListView1.Font.Name, ListView1.Font.Size, FontStyle.Bold)
         End If
