@@ -564,7 +564,7 @@ Partial Public Class frmSources
         End If
         WorkbookView2.ActiveWorkbook = WBLoaded
 
-        Loadfile()
+        LoadFile()
         CreateCombobox()
         RefreshListView()
         ' The six column titles are reloaded from the new parameter workbook, so the menu built by
