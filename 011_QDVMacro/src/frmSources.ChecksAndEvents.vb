@@ -250,10 +250,10 @@ Partial Public Class frmSources
         For Each Kind In SetOfField
 
             ' Row is converted with CInt, so it must hold a whole row number.
-            TempColk = ReturnTag(Task.Minute.GetFieldValue(CInt(Row), Kind.ToString & "_KindID"))
+            TempColk = ReturnTag(Task.Minute.GetFieldValue(CInt(Row), Kind & "_KindID"))
 
             If Mycol = TempColk Then
-                PrixParKind = Task.Minute.GetFieldValue(CInt(Row), Kind.ToString & "_CalculatedSellingPricePerUnit")
+                PrixParKind = Task.Minute.GetFieldValue(CInt(Row), Kind & "_CalculatedSellingPricePerUnit")
                 PriceSum += Val(PrixParKind)
             End If
         Next

@@ -109,7 +109,7 @@ Partial Public Class frmSources
 
         ' Only the first character of the column and row parts is tested. Colons are trimmed
         ' first, so a range part like "B:" still counts as a letter.
-        If ListInfo.Length > 2 AndAlso Char.IsLetter(ListInfo(1).ToString().Trim(":")) AndAlso Char.IsNumber(ListInfo(2).ToString()) Then
+        If ListInfo.Length > 2 AndAlso Char.IsLetter(ListInfo(1).Trim(":")) AndAlso Char.IsNumber(ListInfo(2)) Then
             Cell = Cell
             CellIsCorrect = True
         End If
@@ -134,8 +134,8 @@ Partial Public Class frmSources
             Exit Function
         End If
 
-        If Char.IsLetter(ListInfo(1).ToString().Trim(":")) Then
-            Cell = ListInfo(1).ToString().Trim(":")
+        If Char.IsLetter(ListInfo(1).Trim(":")) Then
+            Cell = ListInfo(1).Trim(":")
             ColIsCorrect = True
         End If
 

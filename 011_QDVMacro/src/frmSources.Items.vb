@@ -378,8 +378,8 @@ Partial Public Class frmSources
                 Dim minuterowscount As Integer = eachtask.Minute.GetRowsCount
                 For i As Integer = 1 To minuterowscount
                     For Each col As String In SetOfField
-                        Dim FieldIDKind As String = col.ToString + "_KindID"
-                        Dim FieldIDFullName As String = col.ToString + "_FullName"
+                        Dim FieldIDKind As String = col + "_KindID"
+                        Dim FieldIDFullName As String = col + "_FullName"
 
                         Dim KindID As String = eachtask.Minute.GetFieldValue(i, FieldIDKind)
                         Dim FullName As String = eachtask.Minute.GetFieldValue(i, FieldIDFullName)

@@ -48,7 +48,7 @@ Partial Public Class frmSources
         For Each pID As String In MinuteIDItem
             Dim newItem(1) As String
             ' Each entry must contain "|", or newItem(1) does not exist.
-            newItem = pID.ToString.Split("|"c)
+            newItem = pID.Split("|"c)
             Dim item1 As New ListViewItem
             Dim Col1Item1 As New ListViewItem.ListViewSubItem
 
