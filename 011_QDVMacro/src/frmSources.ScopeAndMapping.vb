@@ -38,9 +38,9 @@ Partial Public Class frmSources
     Dim ItemNumber As String
     Dim IsTask As Boolean
 
-    Dim lvi1 As ListViewItem
-    Dim lvi2 As ListViewItem.ListViewSubItem
-    Dim lvi3 As ListViewItem.ListViewSubItem
+    Dim RowItem As ListViewItem
+    Dim DescriptionSubItem As ListViewItem.ListViewSubItem
+    Dim HexSubItem As ListViewItem.ListViewSubItem
     Dim Hexa As String
     Dim SelectedIndices As ListView.SelectedIndexCollection
     Dim Number As Integer = 0
@@ -63,20 +63,20 @@ Partial Public Class frmSources
         Name = CStr(mTask.GetFieldValue("WBS_Description"))
         Hexa = CStr(mTask.GetFieldValue("WBS_HexIndex"))
         IsTask = CBool(mTask.GetFieldValue("WBS_IsATask"))
-        lvi1 = New ListViewItem()
-        lvi2 = New ListViewItem.ListViewSubItem()
-        lvi3 = New ListViewItem.ListViewSubItem()
+        RowItem = New ListViewItem()
+        DescriptionSubItem = New ListViewItem.ListViewSubItem()
+        HexSubItem = New ListViewItem.ListViewSubItem()
         ' An empty item number is shown as "-" and a description of "0" as empty.
-        lvi1.Text = If(ItemNumber = "", "-", ItemNumber)
+        RowItem.Text = If(ItemNumber = "", "-", ItemNumber)
         If Not IsTask Then
-          lvi1.Font = New Font(ListView1.Font.Name, ListView1.Font.Size, FontStyle.Bold)
+          RowItem.Font = New Font(ListView1.Font.Name, ListView1.Font.Size, FontStyle.Bold)
         End If
         ' Chapters are bold, and bold rows are what every selection routine skips.
-        lvi1.Tag = If(IsTask, "Minute", "Chapter")
-        lvi2.Text = If(Name = "0", "", Name)
-        lvi3.Text = Hexa
-        lvi1.SubItems.AddRange(New ListViewItem.ListViewSubItem() {lvi2, lvi3})
-        ListView1.Items.Add(lvi1)
+        RowItem.Tag = If(IsTask, "Minute", "Chapter")
+        DescriptionSubItem.Text = If(Name = "0", "", Name)
+        HexSubItem.Text = Hexa
+        RowItem.SubItems.AddRange(New ListViewItem.ListViewSubItem() {DescriptionSubItem, HexSubItem})
+        ListView1.Items.Add(RowItem)
         If (MyTaskList.Count > 0) Then
           ' A row whose hex index was chosen before is selected again, so reopening the scope
           ' keeps the earlier choice.
